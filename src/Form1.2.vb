@@ -381,10 +381,10 @@ Partial Public Class Form1
 
     Private Sub HelpMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpMenu.Click
         Dim hpath As String = Application.StartupPath
-        ' A trailing backslash is added only when missing, so a root startup path does not end up
+        ' A trailing separator is added only when missing, so a root startup path does not end up
         ' with two.
-        If CStr(hpath.Last) <> "\" Then
-            hpath = hpath & "\"
+        If CStr(hpath.Last) <> IO.Path.DirectorySeparatorChar Then
+            hpath = hpath & IO.Path.DirectorySeparatorChar
         End If
         Process.Start(hpath & "xkdyhelp.chm")
     End Sub
@@ -705,6 +705,8 @@ Partial Public Class Form1
 
     Private Sub pd_BeginPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
 
+        ' Every run, a preview or a print, starts again at the first row of the range.
+        dyyls = Val(frtex.Text)
         ' The flag is set only for a real print run, never for a preview.
         If Not pDocument.PrintController.IsPreview Then
             IsDisplayedFlag = True

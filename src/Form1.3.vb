@@ -99,7 +99,7 @@ Partial Public Class Form1
                 txi.Tag = "C"
                 ' Image.FromFile throws if this file is not in the startup folder. Nothing here
                 ' catches it, so the error escapes the mouse-up handler.
-                txi.Image = Image.FromFile(Application.StartupPath & "\tp.jpg")
+                txi.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "tp.jpg"))
                 AddHandler txi.MouseDown, AddressOf downbut
                 AddHandler txi.MouseMove, AddressOf movebut
                 AddHandler txi.Move, AddressOf norecbut
@@ -113,7 +113,7 @@ Partial Public Class Form1
                 txf.Top = Rec.Top
                 txf.Size = Rec.Size
                 txf.Tag = "D001"
-                txf.Image = Image.FromFile(Application.StartupPath & "\ph.jpg")
+                txf.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "ph.jpg"))
                 txf.SizeMode = PictureBoxSizeMode.StretchImage
                 AddHandler txf.MouseDown, AddressOf downbut
                 AddHandler txf.MouseMove, AddressOf movebut

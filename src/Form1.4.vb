@@ -342,10 +342,10 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Buyzbm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Buyzbm.Click
+    Private Sub Buyzbm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles YzbmButton.Click
         Dim path As String = Application.StartupPath
-        If path.Last <> "\" Then
-            path += "\"
+        If path.Last <> IO.Path.DirectorySeparatorChar Then
+            path += IO.Path.DirectorySeparatorChar
         End If
         ' The help file is expected beside the executable.
         Diagnostics.Process.Start(path + "xkdyhelp.chm")
@@ -379,7 +379,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Grogj_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Grogj.Enter
+    Private Sub Grogj_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles ObjectGroupBox.Enter
 
     End Sub
 
@@ -449,20 +449,20 @@ Partial Public Class Form1
             End If
             Dim pk As ArrayList = xmlread(mbstra)
             GroupBox1.Enabled = True
-            Texw.Text = LoadedPageLayout.pw
-            Texh.Text = LoadedPageLayout.ph
-            If LoadedPageLayout.lac.ToLower = "true" Then
+            Texw.Text = LoadedPageLayout.PageWidth
+            Texh.Text = LoadedPageLayout.PageHeight
+            If LoadedPageLayout.LayoutCode.ToLower = "true" Then
                 Radhx.Checked = True
             Else
                 Radzx.Checked = True
             End If
-            Texphdir.Text = LoadedPageLayout.pho
+            Texphdir.Text = LoadedPageLayout.PhotoFlag
             ' The saved photo column is applied only if Comcol holds that many items, which
             ' happens only after a spreadsheet is loaded.
             If Comcol.Items.Count > LoadedPageLayout.phocol Then
                 Comcol.SelectedIndex = LoadedPageLayout.phocol
             End If
-            ExtensionComboBox.Text = LoadedPageLayout.zkm
+            ExtensionComboBox.Text = LoadedPageLayout.ControlMode
             Bupaok.PerformClick()
             NUptop.Value = LoadedPageLayout.martop
             NUpbutm.Value = LoadedPageLayout.marbut
@@ -470,13 +470,13 @@ Partial Public Class Form1
             NUpright.Value = LoadedPageLayout.marright
             HcotNumericUpDown.Value = LoadedPageLayout.hcot
             NUscot.Value = LoadedPageLayout.scot
-            HjgNumericUpDown.Value = LoadedPageLayout.hjg
-            SjgNumericUpDown.Value = LoadedPageLayout.sjg
-            Texcaw.Text = LoadedPageLayout.cw
-            Texcah.Text = LoadedPageLayout.ch
+            HjgNumericUpDown.Value = LoadedPageLayout.RowSpacing
+            SjgNumericUpDown.Value = LoadedPageLayout.ColumnSpacing
+            Texcaw.Text = LoadedPageLayout.CardWidth
+            Texcah.Text = LoadedPageLayout.CardHeight
             _textEdited = True
             Butymset.PerformClick()
-            mbstr = LoadedPageLayout.bjph
+            mbstr = LoadedPageLayout.BackgroundImage
             ' A missing background file ends the load here, before any old objects are removed or
             ' new ones created.
             If mbstr <> "" Then
@@ -573,7 +573,7 @@ Partial Public Class Form1
                     If File.Exists(hm.imeph) Then
                         pho.Image = Image.FromFile(hm.imeph)
                     Else
-                        pho.Image = Image.FromFile(Application.StartupPath + "\tp.jpg")
+                        pho.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "tp.jpg"))
                     End If
 
                     AddHandler pho.MouseDown, AddressOf downbut
@@ -591,7 +591,7 @@ Partial Public Class Form1
                     pho.Tag = hm.tagst
                     ' Photo-field objects always show the ph.jpg placeholder on the layout,
                     ' whatever the saved record holds.
-                    pho.Image = Image.FromFile(Application.StartupPath + "\ph.jpg")
+                    pho.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "ph.jpg"))
                     pho.SizeMode = (PictureBoxSizeMode.StretchImage)
 
                     AddHandler pho.MouseDown, AddressOf downbut
@@ -604,7 +604,7 @@ Partial Public Class Form1
                         myyzbm.PostalCode = Grid1.Cell(_headerRowCount, hm.ColumnIndex).Text
                     Else
                         ' Without a matching column, the box shows a fixed sample code.
-                        myyzbm.Text = "744300"
+                        myyzbm.PostalCode = "744300"
                     End If
 
                     myyzbm.Font = hm.TextFont
@@ -634,7 +634,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub TBuopmb_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBuopmb.Click
+    Private Sub TBuopmb_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TemplateButton.Click
         opmb()
     End Sub
 

@@ -141,7 +141,7 @@ Partial Public Class Form1
             ' 二〇〇五.
             Dim x As String = Val(dt.Substring(0, c(0)))
             Dim y As String = ""
-            For z = 0 To x.Length - 1
+            For z As Integer = 0 To x.Length - 1
                 y &= a(Val(x.Substring(z, 1)))
             Next
             FormatChineseNumber = y
@@ -337,13 +337,14 @@ Partial Public Class Form1
     End Sub
 
     Private Sub TButprint_Click(sender As System.Object, e As System.EventArgs) Handles TButprint.Click
+        printzs("p")
     End Sub
 
     Private Sub ConMen_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles ItemContextMenu.Opening
 
     End Sub
 
-    Private Sub TButLdq_Click(sender As System.Object, e As System.EventArgs) Handles TButLdq.Click
+    Private Sub TButLdq_Click(sender As System.Object, e As System.EventArgs) Handles LeftAlignButton.Click
         If ACrol Is Nothing Then
             MsgBox("请先选择一个对象，再设置")
             Exit Sub
@@ -355,7 +356,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub TButCdq_Click(sender As System.Object, e As System.EventArgs) Handles TButCdq.Click
+    Private Sub TButCdq_Click(sender As System.Object, e As System.EventArgs) Handles CenterAlignButton.Click
         If ACrol Is Nothing Then
             MsgBox("请先选择一个对象，再设置")
             Exit Sub
@@ -364,7 +365,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub TButRdq_Click(sender As System.Object, e As System.EventArgs) Handles TButRdq.Click
+    Private Sub TButRdq_Click(sender As System.Object, e As System.EventArgs) Handles RdqToolbarButton.Click
         If ACrol Is Nothing Then
             MsgBox("请先选择一个对象，再设置")
             Exit Sub
@@ -397,7 +398,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub NUhcot_ValueChanged(sender As System.Object, e As System.EventArgs) Handles NUhcot.ValueChanged
+    Private Sub NUhcot_ValueChanged(sender As System.Object, e As System.EventArgs) Handles HcotNumericUpDown.ValueChanged
         _textEdited = False
     End Sub
 

@@ -153,7 +153,7 @@ Partial Class Form1
         Me.DxStatusLabel = New System.Windows.Forms.ToolStripStatusLabel
         Me.sylLabe = New System.Windows.Forms.ToolStripStatusLabel
         Me.dailog = New System.Windows.Forms.FolderBrowserDialog
-        Me.Fd = New System.Windows.Forms.FontDialog
+        Me.FontPicker = New System.Windows.Forms.FontDialog
         Me.PageSetupDialog1 = New System.Windows.Forms.PageSetupDialog
         Me.PrintDocument1 = New System.Drawing.Printing.PrintDocument
         Me.PrintPreviewDialog1 = New System.Windows.Forms.PrintPreviewDialog
@@ -1243,9 +1243,9 @@ Partial Class Form1
         Me.sylLabe.Name = "sylLabe"
         resources.ApplyResources(Me.sylLabe, "sylLabe")
         '
-        'Fd
+        'FontPicker
         '
-        Me.Fd.ShowColor = True
+        Me.FontPicker.ShowColor = True
         '
         'PrintPreviewDialog1
         '

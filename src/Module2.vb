@@ -267,9 +267,9 @@ Module Module2
             If fe = "xls" Or fe = "xls".ToUpper Then strConn = "Provider=Microsoft.Jet.OleDb.4.0;data source=" & FileFullPath & ";Extended Properties='Excel 8.0; HDR=NO; IMEX=1'"
             If fe = "xlsx" Or fe = "xlsx".ToUpper Then strConn = "Provider=Microsoft.Ace.OleDb.12.0;data source=" & FileFullPath & ";Extended Properties='Excel 12.0; HDR=NO; IMEX=1'"
             Dim tjagd As String
-            ' The query always reads [Sheet1$]; SheetName only names the filled table. wherst is
+            ' The query reads the sheet SheetName, which also names the filled table. wherst is
             ' appended as is and must be a complete condition.
-            tjagd = "select * from [Sheet1$] where " + wherst
+            tjagd = "select * from [" & SheetName & "] where " + wherst
             Dim myConn As New System.Data.OleDb.OleDbConnection(strConn)
             myConn.Open()
             Dim Ds As New DataSet
