@@ -27,11 +27,16 @@ Namespace Global.FlexCell
 
         Public Sub SetDataBinding(ByVal table As DataTable)
             DataSource = table
+        End Sub
+
+        ' The rows are made again whenever the binding completes, so they are numbered then.
+        Protected Overrides Sub OnDataBindingComplete(ByVal e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs)
             If DisplayRowNumber Then
                 For Each r As System.Windows.Forms.DataGridViewRow In MyBase.Rows
                     r.HeaderCell.Value = CStr(r.Index + 1)
                 Next
             End If
+            MyBase.OnDataBindingComplete(e)
         End Sub
 
         Public Shadows ReadOnly Property Rows As Integer
@@ -103,6 +108,7 @@ Namespace Global.FlexCell
         Public Sub PrintPreview()
             Using dlg As New PrintPreviewDialog
                 dlg.Document = _document
+                dlg.ClientSize = New Size(900, 700)
                 dlg.ShowDialog()
             End Using
         End Sub

@@ -112,4 +112,21 @@ Public Class LayoutTests
                    Assert.Equal(New Point(100, 100), t.Location)
                End Sub)
     End Sub
+    <Fact>
+    Public Sub TypedBoxesPlaceAndSizeTheSelection()
+        UI.Run(Sub()
+                   Dim f As Form1 = LaidOut()
+                   Dim t As Control = Place(f, f.Butbt, 100, 100, 200, 60)
+                   UI.Mouse(t, "Down", 5, 5)
+                   Assert.Equal("25,25,50,15", String.Join(",", f.Texleft.Text, f.Textop.Text, f.STexw.Text, f.STexh.Text))
+                   f.Texleft.Text = "30"
+                   f.Textop.Text = "40"
+                   UI.Invoke(f.Texleft, "OnLeave", EventArgs.Empty)
+                   Assert.Equal(New Point(120, 160), t.Location)
+                   f.STexw.Text = "60"
+                   f.STexh.Text = "20"
+                   UI.Invoke(f.STexh, "OnLeave", EventArgs.Empty)
+                   Assert.Equal(New Size(240, 80), t.Size)
+               End Sub)
+    End Sub
 End Class
