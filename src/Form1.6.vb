@@ -86,6 +86,11 @@ Partial Public Class Form1
         AddHandler pDocument.BeginPrint, AddressOf pd_BeginPrint
         AddHandler pDocument.PrintPage, AddressOf pd_PrintPage
         If pv = "v" Then
+            ' Mono's preview dialog gives its print button no action: a click on it prints the document here.
+            For Each tb As ToolBar In PrintPreviewDialog1.Controls.OfType(Of ToolBar)()
+                RemoveHandler tb.MouseUp, AddressOf previewprint
+                AddHandler tb.MouseUp, AddressOf previewprint
+            Next
             PrintPreviewDialog1.Document = pDocument
             PrintPreviewDialog1.ShowDialog()
         Else
@@ -93,23 +98,39 @@ Partial Public Class Form1
         End If
     End Sub
 
+    Private Sub previewprint(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If CType(sender, ToolBar).Buttons(0).Rectangle.Contains(e.Location) Then
+            ' The preview leaves its own controller on the document.
+            PrintPreviewDialog1.Document.PrintController = New StandardPrintController
+            PrintPreviewDialog1.Document.Print()
+        End If
+    End Sub
+
     ''' <summary>
-    ''' One page: from the margins, card after card across and then down, from row dyyls on.
+    ''' One page: from the margins, card after card across and then down, from row dyyls on. The
+    ''' page is drawn three times as fine on a picture first and that picture printed, since Mono's printer
+    ''' graphics measure text and pictures in different units.
     ''' </summary>
     Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
         Dim lr As Integer = Val(lrtex.Text)
-        For sr As Integer = 0 To scot - 1
-            For hr As Integer = 0 To hcot - 1
-                If dyyls > lr Then Exit For
-                Dim x As Single = ps.Margins.Left + hr * (kzw + HjgNumericUpDown.Value)
-                Dim y As Single = ps.Margins.Top + sr * (kzh + SjgNumericUpDown.Value)
-                printcard(e.Graphics, x, y, dyyls)
-                dyyls += 1
-            Next
-        Next
-        If Not IsRegistered Then
-            e.Graphics.DrawString(TrialNoticeText, New Font("宋体", 10), Brushes.Red, ps.Margins.Left, e.PageBounds.Height - 30)
-        End If
+        Using pg As New Bitmap(e.PageBounds.Width * 3, e.PageBounds.Height * 3)
+            Using g As Graphics = Graphics.FromImage(pg)
+                g.ScaleTransform(3, 3)
+                For sr As Integer = 0 To scot - 1
+                    For hr As Integer = 0 To hcot - 1
+                        If dyyls > lr Then Exit For
+                        Dim x As Single = ps.Margins.Left + hr * (kzw + HjgNumericUpDown.Value)
+                        Dim y As Single = ps.Margins.Top + sr * (kzh + SjgNumericUpDown.Value)
+                        printcard(g, x, y, dyyls)
+                        dyyls += 1
+                    Next
+                Next
+                If Not IsRegistered Then
+                    g.DrawString(TrialNoticeText, New Font("宋体", 10), Brushes.Red, ps.Margins.Left, e.PageBounds.Height - 30)
+                End If
+            End Using
+            e.Graphics.DrawImage(pg, 0, 0, e.PageBounds.Width, e.PageBounds.Height)
+        End Using
         e.HasMorePages = dyyls <= lr And hcot * scot > 0
     End Sub
 
@@ -128,7 +149,7 @@ Partial Public Class Form1
             Dim br As New SolidBrush(con.ForeColor)
             Select Case whodx(con.Tag)
                 Case "A"
-                    g.DrawString(con.Text, con.Font, br, rc)
+                    g.DrawString(con.Text, con.Font, br, rc, format1)
                     If GdFkCheckBox.Checked Then g.DrawRectangle(Pens.Black, rc.X, rc.Y, rc.Width, rc.Height)
                 Case "B"
                     Dim sf As StringFormat = format1

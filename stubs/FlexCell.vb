@@ -121,28 +121,34 @@ Namespace Global.FlexCell
         End Sub
 
         ' Prints the header row and then the data rows as a table of boxes, as many rows to a page
-        ' as fit between the margins.
+        ' as fit between the margins. The page is drawn three times as fine on a picture first, since Mono's
+        ' printer graphics measure text and pictures in different units.
         Private Sub PrintGridPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
-            Dim f As Font = If(DefaultCellStyle.Font, Font)
-            Dim h As Single = f.GetHeight(e.Graphics) + 6
-            Dim y As Single = e.MarginBounds.Top
-            PrintGridRow(e, 0, y, h, f)
-            y += h
-            Do While _printRow < MyBase.Rows.Count AndAlso y + h <= e.MarginBounds.Bottom
-                _printRow += 1
-                PrintGridRow(e, _printRow, y, h, f)
-                y += h
-            Loop
+            Using pg As New Bitmap(e.PageBounds.Width * 3, e.PageBounds.Height * 3)
+                Using g As Graphics = Graphics.FromImage(pg)
+                    g.ScaleTransform(3, 3)
+                    Dim f As Font = If(DefaultCellStyle.Font, Font)
+                    Dim h As Single = f.GetHeight(g) + 6
+                    Dim y As Single = e.MarginBounds.Top
+                    PrintGridRow(g, e.MarginBounds.Left, 0, y, h, f)
+                    y += h
+                    Do While _printRow < MyBase.Rows.Count AndAlso y + h <= e.MarginBounds.Bottom
+                        _printRow += 1
+                        PrintGridRow(g, e.MarginBounds.Left, _printRow, y, h, f)
+                        y += h
+                    Loop
+                End Using
+                e.Graphics.DrawImage(pg, 0, 0, e.PageBounds.Width, e.PageBounds.Height)
+            End Using
             e.HasMorePages = _printRow < MyBase.Rows.Count
         End Sub
 
-        Private Sub PrintGridRow(ByVal e As PrintPageEventArgs, ByVal row As Integer, ByVal y As Single, ByVal h As Single, ByVal f As Font)
-            Dim x As Single = e.MarginBounds.Left
+        Private Sub PrintGridRow(ByVal g As Graphics, ByVal x As Single, ByVal row As Integer, ByVal y As Single, ByVal h As Single, ByVal f As Font)
             For c As Integer = 1 To Cols - 1
                 If Columns(c - 1).Visible Then
                     Dim r As New RectangleF(x, y, Columns(c - 1).Width, h)
-                    e.Graphics.DrawRectangle(Pens.Black, r.X, r.Y, r.Width, r.Height)
-                    e.Graphics.DrawString(CellText(row, c), f, Brushes.Black, New RectangleF(r.X + 3, r.Y + 3, r.Width - 6, r.Height - 6))
+                    g.DrawRectangle(Pens.Black, r.X, r.Y, r.Width, r.Height)
+                    g.DrawString(CellText(row, c), f, Brushes.Black, New RectangleF(r.X + 3, r.Y + 3, r.Width - 6, r.Height - 6))
                     x += r.Width
                 End If
             Next
