@@ -386,7 +386,7 @@ Partial Public Class Form1
         If CStr(hpath.Last) <> IO.Path.DirectorySeparatorChar Then
             hpath = hpath & IO.Path.DirectorySeparatorChar
         End If
-        Process.Start(hpath & "xkdyhelp.chm")
+        openhelp(hpath & "xkdyhelp.chm")
     End Sub
 
     Private Sub ATMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ATMenu.Click

@@ -348,7 +348,7 @@ Partial Public Class Form1
             path += IO.Path.DirectorySeparatorChar
         End If
         ' The help file is expected beside the executable.
-        Diagnostics.Process.Start(path + "xkdyhelp.chm")
+        openhelp(path + "xkdyhelp.chm")
     End Sub
 
     Private Sub Butrec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butrec.Click

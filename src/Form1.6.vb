@@ -62,6 +62,18 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
+    ''' Opens a document with the program that the system gives it. Mono hands a document that is
+    ''' not executable to no viewer, so there it goes to xdg-open.
+    ''' </summary>
+    Private Sub openhelp(ByVal fn As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & fn & """")
+        Else
+            Process.Start(fn)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Prints ("v": previews) the cards of the grid rows frtex to lrtex, hcot × scot to a page,
     ''' each filled from its row.
     ''' </summary>
