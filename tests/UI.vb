@@ -62,8 +62,14 @@ Public Class UI
                 Messages.Add(CStr(Field(f, "msgbox_text")))
                 f.DialogResult = Answer
             ElseIf kind = "DialogForm" AndAlso TypeOf Field(f, "owner") Is FileDialog Then
-                If FileName IsNot Nothing Then CType(Field(f, "owner"), FileDialog).FileName = FileName
-                f.DialogResult = If(FileName Is Nothing, DialogResult.Cancel, DialogResult.OK)
+                ' The file name is typed and the dialog's own open or save button pressed.
+                Dim dlg As Object = Field(f, "owner")
+                If FileName Is Nothing Then
+                    f.DialogResult = DialogResult.Cancel
+                Else
+                    CType(Field(dlg, "fileNameComboBox"), ComboBox).Text = FileName
+                    CType(Field(dlg, "openSaveButton"), Button).PerformClick()
+                End If
             ElseIf TypeOf f Is PrintPreviewDialog AndAlso f.Visible Then
                 Previews.Add(CType(f, PrintPreviewDialog).Document)
                 f.Close()
