@@ -3,7 +3,7 @@
 # help viewer) and starts cupsd with a default PDF queue where they are missing.
 set -e
 need=""
-for p in mono-complete xvfb cups printer-driver-cups-pdf fonts-wqy-microhei xdg-utils xchm imagemagick xdotool poppler-utils; do
+for p in mono-complete xvfb cups printer-driver-cups-pdf fonts-wqy-microhei xdg-utils xchm; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then
