@@ -53,7 +53,7 @@ Namespace Global.System.Data.OleDb
         Public Function GetOleDbSchemaTable(ByVal schema As OleDbSchemaGuid, ByVal restrictions() As Object) As DataTable
             Dim t As New DataTable("Tables")
             t.Columns.Add("TABLE_NAME")
-            For Each s As DataTable In ReadWorkbook()
+            For Each s As DataTable In ReadWorkbook(Nothing)
                 t.Rows.Add(s.TableName & "$")
             Next
             Return t
@@ -61,14 +61,15 @@ Namespace Global.System.Data.OleDb
 
         Friend Function ReadSheet(ByVal name As String) As DataTable
             Dim sheet As String = name.TrimEnd("$"c)
-            For Each s As DataTable In ReadWorkbook()
+            For Each s As DataTable In ReadWorkbook(sheet)
                 If String.Equals(s.TableName, sheet, StringComparison.OrdinalIgnoreCase) Then Return s
             Next
             Throw New ArgumentException("工作表不存在：" & name)
         End Function
 
-        ' Every sheet as a table of text cells.
-        Private Function ReadWorkbook() As List(Of DataTable)
+        ' Every sheet as a table of text cells; only the sheet named wanted has its cells read, the
+        ' others come without rows.
+        Private Function ReadWorkbook(ByVal wanted As String) As List(Of DataTable)
             If _state <> ConnectionState.Open Then Throw New InvalidOperationException("连接没有打开")
             Dim sheets As New List(Of DataTable)
             Using st As IO.Stream = IO.File.Open(_path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
@@ -76,7 +77,7 @@ Namespace Global.System.Data.OleDb
                     Do
                         Dim rows As New List(Of Object())
                         Dim width As Integer = 0
-                        Do While reader.Read()
+                        Do While String.Equals(reader.Name, wanted, StringComparison.OrdinalIgnoreCase) AndAlso reader.Read()
                             Dim vals(reader.FieldCount - 1) As Object
                             For i As Integer = 0 To reader.FieldCount - 1
                                 Dim v As Object = reader.GetValue(i)
