@@ -372,7 +372,7 @@ Partial Public Class Form1
 
 
     Private Sub TositeMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TositeMenu.Click
-        Process.Start("http://www.badgeprint.example")
+        openhelp("http://www.badgeprint.example")
     End Sub
 
     Private Sub ZcMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ZcMenu.Click
@@ -664,29 +664,30 @@ Partial Public Class Form1
         If Not _textEdited Then
             ' A column or row count of 0 makes this Decimal division throw, and nothing here
             ' catches it.
-            kzw = (ps.PaperSize.Width - ps.Margins.Left - ps.Margins.Right - (hcot - 1) * HjgNumericUpDown.Value) / hcot
-            kzh = (ps.PaperSize.Height - ps.Margins.Top - ps.Margins.Bottom - (scot - 1) * SjgNumericUpDown.Value) / scot
-            Dim thisw As Single = 0
-            ' PaperSize keeps portrait dimensions, so the card width and height are swapped for
-            ' landscape.
+            Dim thisw As Single = ps.PaperSize.Width, thish As Single = ps.PaperSize.Height
+            ' PaperSize keeps portrait dimensions, so a landscape page is as wide as the paper is
+            ' high.
             If ps.Landscape Then
-                thisw = kzw
-                kzw = kzh
-                kzh = thisw
+                thisw = ps.PaperSize.Height
+                thish = ps.PaperSize.Width
 
             End If
+            kzw = (thisw - ps.Margins.Left - ps.Margins.Right - (hcot - 1) * HjgNumericUpDown.Value) / hcot
+            kzh = (thish - ps.Margins.Top - ps.Margins.Bottom - (scot - 1) * SjgNumericUpDown.Value) / scot
             sxx = New Size(kzw, kzh)
             Texcaw.Text = xstommX(kzw)
             Texcah.Text = xstommY(kzh)
 
             Panemb.Size = sxx
         Else
-            ' Typed card sizes must be between 10 mm and the page size in that direction.
-            If (Val(Texcaw.Text) < 10 Or Val(Texcaw.Text) > Val(Texw.Text)) Then
+            ' Typed card sizes must be between 10 mm and the page size in that direction, as the
+            ' page is turned.
+            Dim pagew As TextBox = If(ps.Landscape, Texh, Texw), pageh As TextBox = If(ps.Landscape, Texw, Texh)
+            If (Val(Texcaw.Text) < 10 Or Val(Texcaw.Text) > Val(pagew.Text)) Then
                 MsgBox("证书尺寸太大或太少")
                 Exit Sub
             End If
-            If (Val(Texcah.Text) < 10 Or Val(Texcah.Text) > Val(Texh.Text)) Then
+            If (Val(Texcah.Text) < 10 Or Val(Texcah.Text) > Val(pageh.Text)) Then
                 MsgBox("证书尺寸太大或太少")
                 Exit Sub
             End If

@@ -407,10 +407,8 @@ Partial Public Class Form1
             fD.ShowColor = True
             fD.Font = ACrol.Font
             fD.Color = ACrol.ForeColor
-            ' The dialog result is not checked. On Cancel the dialog still holds the font and
-            ' colour copied in above, so the item keeps its look and the toolbar is refreshed from
-            ' it.
-            fD.ShowDialog()
+            ' On Cancel the item keeps its look.
+            If fD.ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
             ACrol.Font = fD.Font
             ACrol.ForeColor = fD.Color
             TButcolor.ForeColor = fD.Color

@@ -463,11 +463,11 @@ Partial Public Class Form1
                 Comcol.SelectedIndex = LoadedPageLayout.phocol
             End If
             ExtensionComboBox.Text = LoadedPageLayout.ControlMode
-            Bupaok.PerformClick()
             NUptop.Value = LoadedPageLayout.martop
             NUpbutm.Value = LoadedPageLayout.marbut
             NUpleft.Value = LoadedPageLayout.marleft
             NUpright.Value = LoadedPageLayout.marright
+            Bupaok.PerformClick()
             HcotNumericUpDown.Value = LoadedPageLayout.hcot
             NUscot.Value = LoadedPageLayout.scot
             HjgNumericUpDown.Value = LoadedPageLayout.RowSpacing

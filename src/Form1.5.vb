@@ -7,7 +7,8 @@ Partial Public Class Form1
     ''' label.
     ''' </summary>
     Private Sub TButpase_Click(sender As System.Object, e As System.EventArgs) Handles TButpase.Click
-
+        ' Nothing is pasted until something is copied.
+        If _copiedControl Is Nothing Then Exit Sub
         Select Case whodx(_copiedControl.Tag)
             Case "A"
                 Dim t As New TextBox

@@ -3,6 +3,9 @@ Imports System.Drawing.Drawing2D
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
+    ' Hundredths of an inch to a canvas pixel, at the canvas's 4 pixels to the mm.
+    Private Const pxtoin As Single = 100 / 25.4 / 4
+
     ''' <summary>
     ''' Saves the page and the design objects of _activePanel as a template (.xkm). "o" always asks
     ''' for the file; "s" saves to the template last opened or saved and asks only when there is
@@ -97,6 +100,7 @@ Partial Public Class Form1
         pDocument.DefaultPageSettings = ps
         AddHandler pDocument.BeginPrint, AddressOf pd_BeginPrint
         AddHandler pDocument.PrintPage, AddressOf pd_PrintPage
+        AddHandler pDocument.QueryPageSettings, AddressOf turnpreview
         If pv = "v" Then
             ' Mono's preview dialog gives its print button no action: a click on it prints the document here.
             For Each tb As ToolBar In PrintPreviewDialog1.Controls.OfType(Of ToolBar)()
@@ -119,38 +123,56 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
+    ''' Mono's preview draws each page on a picture of the paper as it stands, so a landscape page
+    ''' is previewed on the paper turned.
+    ''' </summary>
+    Private Sub turnpreview(ByVal sender As Object, ByVal e As QueryPageSettingsEventArgs)
+        If e.PageSettings.Landscape And CType(sender, PrintDocument).PrintController.IsPreview Then
+            e.PageSettings.PaperSize = New PaperSize(e.PageSettings.PaperSize.PaperName, e.PageSettings.PaperSize.Height, e.PageSettings.PaperSize.Width)
+            e.PageSettings.Landscape = False
+        End If
+    End Sub
+
+    ''' <summary>
     ''' One page: from the margins, card after card across and then down, from row dyyls on. The
     ''' page is drawn three times as fine on a picture first and that picture printed, since Mono's printer
     ''' graphics measure text and pictures in different units.
     ''' </summary>
     Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
         Dim lr As Integer = Val(lrtex.Text)
-        Using pg As New Bitmap(e.PageBounds.Width * 3, e.PageBounds.Height * 3)
+        ' Mono gives a landscape page the bounds of the paper as it stands, so they are turned.
+        Dim pb As Size = e.PageBounds.Size
+        If e.PageSettings.Landscape Then pb = New Size(Math.Max(pb.Width, pb.Height), Math.Min(pb.Width, pb.Height))
+        Using pg As New Bitmap(pb.Width * 3, pb.Height * 3)
             Using g As Graphics = Graphics.FromImage(pg)
                 g.ScaleTransform(3, 3)
                 For sr As Integer = 0 To scot - 1
                     For hr As Integer = 0 To hcot - 1
                         If dyyls > lr Then Exit For
-                        Dim x As Single = ps.Margins.Left + hr * (kzw + HjgNumericUpDown.Value)
-                        Dim y As Single = ps.Margins.Top + sr * (kzh + SjgNumericUpDown.Value)
+                        Dim x As Single = ps.Margins.Left + hr * (kzw * pxtoin + HjgNumericUpDown.Value)
+                        Dim y As Single = ps.Margins.Top + sr * (kzh * pxtoin + SjgNumericUpDown.Value)
                         printcard(g, x, y, dyyls)
                         dyyls += 1
                     Next
                 Next
                 If Not IsRegistered Then
-                    g.DrawString(TrialNoticeText, New Font("宋体", 10), Brushes.Red, ps.Margins.Left, e.PageBounds.Height - 30)
+                    g.DrawString(TrialNoticeText, New Font("宋体", 10), Brushes.Red, ps.Margins.Left, pb.Height - 30)
                 End If
             End Using
-            e.Graphics.DrawImage(pg, 0, 0, e.PageBounds.Width, e.PageBounds.Height)
+            e.Graphics.DrawImage(pg, 0, 0, pb.Width, pb.Height)
         End Using
         e.HasMorePages = dyyls <= lr And hcot * scot > 0
     End Sub
 
     ''' <summary>
-    ''' Draws one card at (x, y) in hundredths of an inch, one canvas pixel to each, with the
-    ''' objects of _activePanel filled from grid row r.
+    ''' Draws one card at (x, y) in hundredths of an inch, scaled from the canvas's 4 pixels to
+    ''' the mm, with the objects of _activePanel filled from grid row r.
     ''' </summary>
     Private Sub printcard(ByVal g As Graphics, ByVal x As Single, ByVal y As Single, ByVal r As Integer)
+        Dim gs As GraphicsState = g.Save()
+        g.TranslateTransform(x, y)
+        g.ScaleTransform(pxtoin, pxtoin)
+        g.TranslateTransform(-x, -y)
         If Chemb2.Checked And _activePanel.BackgroundImage IsNot Nothing Then
             g.DrawImage(_activePanel.BackgroundImage, x, y, kzw, kzh)
         End If
@@ -159,16 +181,17 @@ Partial Public Class Form1
             Dim con As Control = _activePanel.Controls(i)
             Dim rc As New RectangleF(x + con.Left, y + con.Top, con.Width, con.Height)
             Dim br As New SolidBrush(con.ForeColor)
+            ' Texts keep their alignment and underline, fixed and fill-in alike.
+            Dim sf As StringFormat = format1
+            If con.AccessibleDescription = "C" Then sf = format2
+            If con.AccessibleDescription = "R" Then sf = format3
+            Dim f As Font = con.Font
+            If tftobe(con.AccessibleName) Then f = New Font(f, f.Style Or FontStyle.Underline)
             Select Case whodx(con.Tag)
                 Case "A"
-                    g.DrawString(con.Text, con.Font, br, rc, format1)
+                    g.DrawString(con.Text, f, br, rc, sf)
                     If GdFkCheckBox.Checked Then g.DrawRectangle(Pens.Black, rc.X, rc.Y, rc.Width, rc.Height)
                 Case "B"
-                    Dim sf As StringFormat = format1
-                    If con.AccessibleDescription = "C" Then sf = format2
-                    If con.AccessibleDescription = "R" Then sf = format3
-                    Dim f As Font = con.Font
-                    If tftobe(con.AccessibleName) Then f = New Font(f, f.Style Or FontStyle.Underline)
                     g.DrawString(Grid1.Cell(r, dxindex(con.Tag)).Text, f, br, rc, sf)
                     If Chetcfk.Checked Then g.DrawRectangle(Pens.Black, rc.X, rc.Y, rc.Width, rc.Height)
                 Case "C"
@@ -195,5 +218,6 @@ Partial Public Class Form1
             pn.DashStyle = {DashStyle.Solid, DashStyle.Dash, DashStyle.Dot, DashStyle.DashDot}(Math.Max(Comcutline.SelectedIndex, 0))
             g.DrawRectangle(pn, x, y, kzw, kzh)
         End If
+        g.Restore(gs)
     End Sub
 End Class

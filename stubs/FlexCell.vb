@@ -23,6 +23,15 @@ Namespace Global.FlexCell
             AllowUserToAddRows = False
             AddHandler _document.BeginPrint, Sub() _printRow = 0
             AddHandler _document.PrintPage, AddressOf PrintGridPage
+            ' Mono's preview draws each page on a picture of the paper as it stands, so a landscape
+            ' page is previewed on the paper turned.
+            AddHandler _document.QueryPageSettings,
+                Sub(s, e)
+                    If e.PageSettings.Landscape And _document.PrintController.IsPreview Then
+                        e.PageSettings.PaperSize = New PaperSize(e.PageSettings.PaperSize.PaperName, e.PageSettings.PaperSize.Height, e.PageSettings.PaperSize.Width)
+                        e.PageSettings.Landscape = False
+                    End If
+                End Sub
         End Sub
 
         Public Sub SetDataBinding(ByVal table As DataTable)
@@ -101,14 +110,22 @@ Namespace Global.FlexCell
             Return CStr(v)
         End Function
 
+        ' A preview leaves its own controller on the document, so printing and each preview begin
+        ' with a standard one.
         Public Sub Print()
+            _document.PrintController = New StandardPrintController
             _document.Print()
         End Sub
 
         Public Sub PrintPreview()
             Using dlg As New PrintPreviewDialog
+                _document.PrintController = New StandardPrintController
                 dlg.Document = _document
                 dlg.ClientSize = New Size(900, 700)
+                ' Mono's preview dialog gives its print button no action: a click on it prints the grid.
+                For Each tb As System.Windows.Forms.ToolBar In dlg.Controls.OfType(Of System.Windows.Forms.ToolBar)()
+                    AddHandler tb.MouseUp, Sub(s, e) If tb.Buttons(0).Rectangle.Contains(e.Location) Then Print()
+                Next
                 dlg.ShowDialog()
             End Using
         End Sub
@@ -124,7 +141,10 @@ Namespace Global.FlexCell
         ' as fit between the margins. The page is drawn three times as fine on a picture first, since Mono's
         ' printer graphics measure text and pictures in different units.
         Private Sub PrintGridPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
-            Using pg As New Bitmap(e.PageBounds.Width * 3, e.PageBounds.Height * 3)
+            ' Mono gives a landscape page the bounds of the paper as it stands, so they are turned.
+            Dim pb As Size = e.PageBounds.Size
+            If e.PageSettings.Landscape Then pb = New Size(Math.Max(pb.Width, pb.Height), Math.Min(pb.Width, pb.Height))
+            Using pg As New Bitmap(pb.Width * 3, pb.Height * 3)
                 Using g As Graphics = Graphics.FromImage(pg)
                     g.ScaleTransform(3, 3)
                     Dim f As Font = If(DefaultCellStyle.Font, Font)
@@ -138,7 +158,7 @@ Namespace Global.FlexCell
                         y += h
                     Loop
                 End Using
-                e.Graphics.DrawImage(pg, 0, 0, e.PageBounds.Width, e.PageBounds.Height)
+                e.Graphics.DrawImage(pg, 0, 0, pb.Width, pb.Height)
             End Using
             e.HasMorePages = _printRow < MyBase.Rows.Count
         End Sub

@@ -142,9 +142,14 @@ Public Class DataTests
                    Dim f As Form1 = LayoutTests.NewForm1()
                    f.TButopen.PerformClick()
                    f.TabControl1.SelectedIndex = 1
-                   UI.Previews.Clear()
+                   UI.Shown.Clear()
                    f.PrvMenuItem.PerformClick()
-                   Assert.Equal(3, PrintTests.Pages(UI.Previews.Single()).Count)
+                   f.PrvMenuItem.PerformClick()
+                   Assert.Equal(New Integer() {3, 3}, UI.Shown.ToArray())
+                   ' After a preview the menu still prints.
+                   Dim n As Integer = PrintTests.PdfCount()
+                   f.PrMenuItem.PerformClick()
+                   PrintTests.WaitForPdf(n)
                End Sub)
     End Sub
 End Class

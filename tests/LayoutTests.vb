@@ -129,4 +129,66 @@ Public Class LayoutTests
                    Assert.Equal(New Size(240, 80), t.Size)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub LandscapeCardsShareTheTurnedPage()
+        UI.Run(Sub()
+                   Dim f As Form1 = NewForm1()
+                   f.Radhx.Checked = True
+                   For Each m As NumericUpDown In {f.NUptop, f.NUpbutm, f.NUpleft, f.NUpright}
+                       m.Value = 20
+                   Next
+                   f.Bupaok.PerformClick()
+                   f.HcotNumericUpDown.Value = 3
+                   f.NUscot.Value = 2
+                   f.HjgNumericUpDown.Value = 10
+                   f.SjgNumericUpDown.Value = 10
+                   f.Butymset.PerformClick()
+                   ' Three across the 1169 of the turned page, two down its 827.
+                   Assert.Equal("92,97", f.Texcaw.Text & "," & f.Texcah.Text)
+                   ' A typed card is measured against the page as turned.
+                   f.Texcaw.Text = "250"
+                   f.Texcah.Text = "50"
+                   f.Butymset.PerformClick()
+                   Assert.Equal(New Size(1000, 200), f.Panemb.Size)
+                   f.Texcah.Text = "250"
+                   f.Butymset.PerformClick()
+                   Assert.Equal("证书尺寸太大或太少", UI.Messages.Last())
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ToolbarPastesOnlyWhatWasCopied()
+        UI.Run(Sub()
+                   Dim f As Form1 = LaidOut()
+                   Dim t As Control = Place(f, f.Butgt, 100, 100, 200, 60)
+                   ' Placing drops what was copied, so paste does nothing.
+                   f.TButpase.PerformClick()
+                   Assert.Equal(1, f.Panemb.Controls.OfType(Of TextBox)().Count())
+                   UI.Mouse(t, "Down", 5, 5)
+                   f.TButcopy.PerformClick()
+                   f.TButpase.PerformClick()
+                   Assert.Equal(New Point(115, 115), f.Panemb.Controls.OfType(Of TextBox)().Single(Function(c) c IsNot t).Location)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FontDialogAppliesOnlyOnOK()
+        UI.Run(Sub()
+                   Dim f As Form1 = LaidOut()
+                   Dim t As Control = Place(f, f.Butgt, 100, 100, 200, 60)
+                   UI.Mouse(t, "Down", 5, 5)
+                   Dim before As Font = t.Font
+                   UI.Answer = DialogResult.Cancel
+                   Try
+                       f.Slfont.PerformClick()
+                   Finally
+                       UI.Answer = DialogResult.OK
+                   End Try
+                   Assert.Equal(before, t.Font)
+                   f.Slfont.PerformClick()
+                   Assert.Equal(UI.PickedFont, t.Font)
+                   Assert.True(f.ItalicButton.Checked)
+               End Sub)
+    End Sub
 End Class

@@ -55,7 +55,9 @@ Public Class TemplateTests
                    Assert.Empty(Objects(f))
                    f.Texw.Text = "100"
                    f.NUptop.Value = 1
+                   f.NUpleft.Value = 1
                    f.Radzx.Checked = True
+                   f.Bupaok.PerformClick()
                    f.HcotNumericUpDown.Value = 1
                    f.TemplateButton.PerformClick()
                    UI.FileName = Nothing
@@ -64,6 +66,8 @@ Public Class TemplateTests
                    Assert.True(f.Radhx.Checked)
                    Assert.Equal(20D, f.NUptop.Value)
                    Assert.Equal(30D, f.NUpleft.Value)
+                   ' The paper takes the template's margins.
+                   Assert.Equal(30, CType(UI.Field(f, "ps"), Printing.PageSettings).Margins.Left)
                    Assert.Equal(2D, f.HcotNumericUpDown.Value)
                    Assert.Equal(10D, f.HjgNumericUpDown.Value)
                    Assert.Equal(1, f.Comcol.SelectedIndex)

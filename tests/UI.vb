@@ -5,12 +5,15 @@ Imports System.Threading
 ''' <summary>
 ''' Runs test code on one UI thread with its own message loop, as the program's forms need, and
 ''' answers the modal dialogs the program opens: a message box is closed with Answer and its text
-''' kept in Messages; a file dialog gets FileName (Cancel when it is Nothing); a print preview is
-''' closed and its document kept in Previews.
+''' kept in Messages; a file dialog gets FileName (Cancel when it is Nothing); a font dialog gets
+''' PickedFont and is closed with Answer; a print preview is drawn, the number of pages it shows
+''' kept in Shown and its document in Previews, and closed.
 ''' </summary>
 Public Class UI
     Public Shared ReadOnly Messages As New List(Of String)
     Public Shared ReadOnly Previews As New List(Of PrintDocument)
+    Public Shared ReadOnly Shown As New List(Of Integer)
+    Public Shared ReadOnly PickedFont As New Font(FontFamily.GenericSerif, 26, FontStyle.Italic)
     Public Shared Answer As DialogResult = DialogResult.OK
     Public Shared FileName As String
     Private Shared host As Form
@@ -70,7 +73,14 @@ Public Class UI
                     CType(Field(dlg, "fileNameComboBox"), ComboBox).Text = FileName
                     CType(Field(dlg, "openSaveButton"), Button).PerformClick()
                 End If
+            ElseIf kind = "DialogForm" AndAlso TypeOf Field(f, "owner") Is FontDialog Then
+                CType(Field(f, "owner"), FontDialog).Font = PickedFont
+                f.DialogResult = Answer
             ElseIf TypeOf f Is PrintPreviewDialog AndAlso f.Visible Then
+                ' The pages are made as the preview is first painted.
+                Dim pv As PrintPreviewControl = CType(f, PrintPreviewDialog).PrintPreviewControl
+                Invoke(pv, "GeneratePreview")
+                Shown.Add(CType(Field(pv, "page_infos"), Array).Length)
                 Previews.Add(CType(f, PrintPreviewDialog).Document)
                 f.Close()
             End If
