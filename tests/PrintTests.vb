@@ -77,7 +77,7 @@ Public Class PrintTests
                    Assert.Equal(Color.White.ToArgb(), pgs(0).GetPixel(second, mid.Y).ToArgb())
                    ' The trial notice is on every page, in red near its foot.
                    For Each pg As Bitmap In pgs
-                       Assert.True(Enumerable.Range(pg.Height - 30, 15).Any(Function(y) Enumerable.Range(0, 300).Any(Function(x) pg.GetPixel(x, y).R > 200 And pg.GetPixel(x, y).G < 100)))
+                       Assert.True(Notice(pg, pg.Height))
                    Next
                    ' A preview run again starts again at the first row of the range.
                    Assert.Equal(2, Previewed(f).Count)
@@ -125,8 +125,7 @@ Public Class PrintTests
                    f.lrtex.Text = "4"
                    ' The third card's right cut line, 389 canvas pixels after it starts at 2 x 389, and
                    ' the trial notice 30 above the foot of the turned page.
-                   Dim whole = Function(pg As Bitmap) Enumerable.Range(1145, 10).Any(Function(x) pg.GetPixel(x, 100).R < 128) And
-                       Enumerable.Range(797, 15).Any(Function(y) Enumerable.Range(0, 300).Any(Function(x) pg.GetPixel(x, y).R > 200 And pg.GetPixel(x, y).G < 100))
+                   Dim whole = Function(pg As Bitmap) Enumerable.Range(1145, 10).Any(Function(x) pg.GetPixel(x, 100).R < 128) And Notice(pg, 827)
                    Dim shown As Bitmap = Previewed(f).Single()
                    Assert.Equal(New Size(1169, 827), shown.Size)
                    Assert.True(whole(shown))
@@ -183,6 +182,11 @@ Public Class PrintTests
     ''' <summary>Where a box on the first card lies on a page with margins of 1.</summary>
     Private Shared Function OnPage(ByVal r As Rectangle) As Rectangle
         Return Rectangle.Round(New RectangleF(1 + r.X * ToInch, 1 + r.Y * ToInch, r.Width * ToInch, r.Height * ToInch))
+    End Function
+
+    ''' <summary>Whether the trial notice stands in red 30 above the foot of a page.</summary>
+    Private Shared Function Notice(ByVal pg As Bitmap, ByVal foot As Integer) As Boolean
+        Return Enumerable.Range(foot - 30, 15).Any(Function(y) Enumerable.Range(0, 300).Any(Function(x) pg.GetPixel(x, y).R > 200 And pg.GetPixel(x, y).G < 100))
     End Function
 
     Private Shared Function Same(ByVal a As Bitmap, ByVal b As Bitmap, ByVal r As Rectangle) As Boolean
