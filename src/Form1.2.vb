@@ -235,8 +235,10 @@ Partial Public Class Form1
                 Comvu1.Items.Clear()
                 rows = extable.Rows.Count
                 textstr = ""
-                ' Starts at row 1, so row 0 of extable is never offered as a filter value.
+                ' Starts at row 1, so row 0 of extable is never offered as a filter value. Empty
+                ' cells are passed over.
                 For i = 1 To rows - 1
+                    If IsDBNull(extable.Rows(i).Item(Comxm1.SelectedIndex)) Then Continue For
                     textstr = CStr(extable.Rows(i).Item(Comxm1.SelectedIndex))
 
                     ' Keeps each value once, so the list holds distinct values in first-seen
@@ -272,7 +274,7 @@ Partial Public Class Form1
             dt = SxGetExcelToDataTableBySheet(bt, ybt, sxstr)
             Grid1.SetDataBinding(dt)
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
 
     End Sub
@@ -305,7 +307,7 @@ Partial Public Class Form1
                 Grid1.SetDataBinding(dt)
 
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Critical)
             End Try
         End If
 
@@ -424,7 +426,7 @@ Partial Public Class Form1
         Try
 
             ' File.Copy does not overwrite. An existing target, or a cancelled folder dialog that
-            ' leaves ddbpath empty, throws here, and the empty Catch hides it.
+            ' leaves ddbpath empty, throws here, and the Catch shows it.
             File.Copy(fdbpath, ddbpath)
             Dim rows As Integer
             Dim Constr As String = ""
@@ -444,6 +446,7 @@ Partial Public Class Form1
 
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         Finally
             If Not ExConnection Is Nothing AndAlso ExConnection.State = ConnectionState.Open Then
                 ExConnection.Close()
@@ -524,6 +527,7 @@ Partial Public Class Form1
 
             End If        ''标尺刻度
         Next
+        Dim oldw As Image = teigw, oldh As Image = teigh
         teigw = b1
         picRulerW.Image = teigw
         Dim hfa As Single = picTemph.Width / 3
@@ -563,6 +567,10 @@ Partial Public Class Form1
         Next
         teigh = b2
         picRulerH.Image = teigh
+        ' The drawing tools and the rulers' earlier pictures are released.
+        g1.Dispose() : g2.Dispose() : pen1.Dispose() : fm.Dispose() : bshr.Dispose()
+        If oldw IsNot Nothing Then oldw.Dispose()
+        If oldh IsNot Nothing Then oldh.Dispose()
 
     End Sub
     Private Sub pinset() ''设置打印机设置

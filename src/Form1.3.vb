@@ -139,6 +139,7 @@ Partial Public Class Form1
                 txyj.Top = Rec.Top
                 txyj.Size = Rec.Size
                 txyj.Tag = "F001"
+                ShapeContainer1.Shapes.Add(txyj)
                 AddHandler txyj.MouseDown, AddressOf downbut
                 AddHandler txyj.MouseMove, AddressOf movebut
                 AddHandler txyj.Move, AddressOf norecbut
@@ -201,6 +202,8 @@ Partial Public Class Form1
     Sub downbut(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         _dragStartX = e.X
         _dragStartY = e.Y
+        ' A shape, such as a rectangle, is not a control and cannot be the selection.
+        If TypeOf sender IsNot Control Then Exit Sub
         ' ACrol is the current selection that all toolbar and text-box edits act on. It stays set
         ' until another item is clicked.
         ACrol = CType(sender, Control)
@@ -215,7 +218,7 @@ Partial Public Class Form1
         Texleft.Text = xstommX(ACrol.Left)
         Textop.Text = xstommY(ACrol.Top)
         STexw.Text = xstommX(ACrol.Width)
-        STexh.Text = xstommX(ACrol.Height)
+        STexh.Text = xstommY(ACrol.Height)
         Slfsize.Text = ACrol.Font.Size
         FontNameLabel.Text = ACrol.Font.Name
         _selectedX = ACrol.Left
@@ -276,13 +279,13 @@ Partial Public Class Form1
         Return Int(x / _canvasWidth * _pageWidth)
     End Function
     Private Function xstommY(ByVal y As Single)
-        Return Int(y / _canvasWidth * _pageWidth)
+        Return Int(y / _canvasHeight * _pageHeight)
     End Function
     Private Function MmToPixelX(ByVal mmx As Single)
         Return Int(mmx * _canvasWidth / _pageWidth)
     End Function
     Private Function MmToPixelY(ByVal mmy As Single)
-        Return Int(mmy * _canvasWidth / _pageWidth)
+        Return Int(mmy * _canvasHeight / _pageHeight)
     End Function
     Private Sub Rec1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Rec1.Click
         Rec1.Left = 0
@@ -318,17 +321,17 @@ Partial Public Class Form1
             If lt < 0 Then Exit Sub
             If lt + ACrol.Width < _canvasWidth And lt > 0 Then ACrol.Left = lt
             Texleft.Text = xstommX(ACrol.Left)
-            Textop.Text = xstommX(ACrol.Top)
+            Textop.Text = xstommY(ACrol.Top)
         Catch ex As Exception
         End Try
     End Sub
     Private Sub totop(ByVal y As Single)
         Try
-            Dim tp As Integer = ACrol.Top + MmToPixelX(y)
+            Dim tp As Integer = ACrol.Top + MmToPixelY(y)
             If tp < 0 Then Exit Sub
             If tp + ACrol.Height < _canvasHeight And tp > 0 Then ACrol.Top = tp
             Texleft.Text = xstommX(ACrol.Left)
-            Textop.Text = xstommX(ACrol.Top)
+            Textop.Text = xstommY(ACrol.Top)
         Catch ex As Exception
         End Try
     End Sub
@@ -342,7 +345,7 @@ Partial Public Class Form1
             If lt < 0 Then Exit Sub
             If ACrol.Left + lt < _canvasWidth And lt > 5 Then ACrol.Width = lt
             STexw.Text = xstommX(ACrol.Width)
-            STexh.Text = xstommX(ACrol.Height)
+            STexh.Text = xstommY(ACrol.Height)
         Catch ex As Exception
         End Try
     End Sub
@@ -351,11 +354,11 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub toheight(ByVal y As Single)
         Try
-            Dim tp As Integer = ACrol.Height + MmToPixelX(y)
+            Dim tp As Integer = ACrol.Height + MmToPixelY(y)
             If tp < 0 Then Exit Sub
             If ACrol.Top + tp < _canvasHeight And tp > 5 Then ACrol.Height = tp
             STexw.Text = xstommX(ACrol.Width)
-            STexh.Text = xstommX(ACrol.Height)
+            STexh.Text = xstommY(ACrol.Height)
         Catch ex As Exception
         End Try
     End Sub

@@ -24,7 +24,7 @@ Partial Public Class Form1
             Formexcel.ShowDialog()
             Exit Sub
         End If
-        ' Any load failure is swallowed here, leaving opexce unchanged.
+        ' A sheet that cannot be read is shown in a message, leaving opexce and the lists unchanged.
         Try
             extable = GetExcelToDataTableBySheet(bt, yb)
             sxtable = extable
@@ -59,6 +59,7 @@ Partial Public Class Form1
             getdycol()
             opexce = True
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -188,9 +189,9 @@ Partial Public Class Form1
                     myimg.Image = Image.FromFile(Labph.Text)
                     myimg.SizeMode = (PictureBoxSizeMode.StretchImage)
                 End If
+                ' A C tag carries the image file path after the letter rather than a column number.
+                ACrol.Tag = "C" + Labph.Text
             End If
-            ' A C tag carries the image file path after the letter rather than a column number.
-            ACrol.Tag = "C" + Labph.Text
         End If
     End Sub
 
@@ -300,12 +301,12 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Menu items read "column.name". The part before the last dot is the grid column index written
+    ''' Menu items read "column.name". The part before the first dot is the grid column index written
     ''' into the selected object's tag.
     ''' </summary>
     Private Sub ConMen_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ItemContextMenu.ItemClicked
         Dim items As String = e.ClickedItem.Text
-        Dim po As Integer = items.LastIndexOf(".")
+        Dim po As Integer = items.IndexOf(".")
         Dim col1 As String = ""
         Dim col2 As String = ""
         Dim bm As String = ""
@@ -356,11 +357,13 @@ Partial Public Class Form1
         If TabControl2.SelectedIndex = 0 Then
             mypan = Panemb
         Else
+            mypan = _activePanel
         End If
         ' The button toggles: with a background set it clears it, otherwise it asks for one. The
         ' caption names what the next click will do.
         If mypan.BackgroundImage IsNot Nothing Then
             Butrec.Text = "背景"
+            mypan.BackgroundImage.Dispose()
             mypan.BackgroundImage = Nothing
         Else
             Dim bjimg As String
@@ -630,7 +633,7 @@ Partial Public Class Form1
                 bmpatst2 = mbstra
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -659,6 +662,7 @@ Partial Public Class Form1
                 pan.Controls.Remove(deletecol.Item(i))
             Next
         End If
+        If pan.BackgroundImage IsNot Nothing Then pan.BackgroundImage.Dispose()
         pan.BackgroundImage = Nothing
     End Sub
 

@@ -47,10 +47,14 @@ Partial Public Class Form1
                         t2.Top = _copiedControl.Top + pmoa
                     Else
                         MsgBox("超出模板边界，不能粘贴！")
+                        _activePanel.Controls.Remove(t2)
+                        Exit Sub
                     End If
 
                 Else
                     MsgBox("超出模板边界，不能粘贴！")
+                    _activePanel.Controls.Remove(t2)
+                    Exit Sub
                 End If
 
                 t2.Size = _copiedControl.Size
@@ -58,6 +62,7 @@ Partial Public Class Form1
                 AddHandler t2.MouseDown, AddressOf downbut
                 AddHandler t2.MouseMove, AddressOf movebut
                 AddHandler t2.Move, AddressOf norecbut
+                pmoa = pmoa + 15
         End Select
 
     End Sub
@@ -279,14 +284,14 @@ Partial Public Class Form1
 
 
                 Butphotest.Text = "清除检测"
+                _checkedFirst = Val(frtex.Text) : _checkedLast = Val(lrtex.Text) : _checkedCol = Comcol.SelectedIndex
             Else
 
             End If
         ElseIf Butphotest.Text = "清除检测" Then
-            ' Recolours whatever range frtex and lrtex hold now, which need not be the range that
-            ' was checked.
-            For m = Val(frtex.Text) To Val(lrtex.Text)
-                Grid1.Cell(m, Comcol.SelectedIndex).ForeColor = Color.Black
+            ' Recolours the rows and the column that the check marked.
+            For m = _checkedFirst To _checkedLast
+                Grid1.Cell(m, _checkedCol).ForeColor = Color.Black
             Next
             Butphotest.Text = "检测照片"
         Else
@@ -487,8 +492,7 @@ Partial Public Class Form1
 
     Private Sub Butcol_Click(sender As System.Object, e As System.EventArgs) Handles Butcol.Click
         Dim kjk As New ColorDialog()
-        kjk.ShowDialog()
-        Butcol.BackColor = kjk.Color
+        If kjk.ShowDialog() = Windows.Forms.DialogResult.OK Then Butcol.BackColor = kjk.Color
         kjk.Dispose()
 
     End Sub

@@ -51,6 +51,8 @@ Partial Public Class Form1
     Dim cour As Boolean = False
     Dim accolt As Integer = 0
     Dim _placeKind As Integer = 0
+    ' The first and last rows and the column that the photo check marked.
+    Dim _checkedFirst, _checkedLast, _checkedCol As Integer
     ''' <summary>
     ''' The ten digit characters as strings in order, so z(n) is the text of digit n. Any index
     ''' outside 0 to 9 raises IndexOutOfRangeException.

@@ -86,7 +86,7 @@ Module Module2
         st = st.Trim
         ' Only one trailing f is removed, and only after trimming: delast(" 1,2, ", ",") gives
         ' "1,2".
-        If Mid(st, Len(st), 1) = f Then
+        If Len(st) > 0 AndAlso Mid(st, Len(st), 1) = f Then
             d = Mid(st, 1, Len(st) - 1)
             Return d
         Else
@@ -129,6 +129,7 @@ Module Module2
             Dim dt As DataTable = ClassDB.GetDataSet(s)
             Form1.Grid1.SetDataBinding(dt)
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         Finally
             ClassDB.disp()
             Form1.Grid1.Column(1).Width = 0
@@ -207,6 +208,7 @@ Module Module2
         End Try
     End Function
     Public Function GetExcelToDataTableBySheet(ByVal FileFullPath As String, ByVal SheetName As String) As DataTable
+        Dim myConn As System.Data.OleDb.OleDbConnection = Nothing
         Try
             Dim fn As String = FileFullPath
             Dim leng As Integer = fn.Length - (fn.LastIndexOf(".") + 1)
@@ -214,21 +216,22 @@ Module Module2
             Dim strConn As String
             If fe = "xls" Or fe = "xls".ToUpper Then strConn = "Provider=Microsoft.Jet.OleDb.4.0;data source=" & FileFullPath & ";Extended Properties='Excel 8.0; HDR=NO; IMEX=1'"
             If fe = "xlsx" Or fe = "xlsx".ToUpper Then strConn = "Provider=Microsoft.Ace.OleDb.12.0;data source=" & FileFullPath & ";Extended Properties='Excel 12.0; HDR=NO; IMEX=1'"
-            Dim myConn As New System.Data.OleDb.OleDbConnection(strConn)
+            myConn = New System.Data.OleDb.OleDbConnection(strConn)
             myConn.Open()
             Dim Ds As New DataSet
             Dim mySqlCmd As New System.Data.OleDb.OleDbDataAdapter( _
             String.Format("SELECT * FROM [{0}]", SheetName), myConn)
             mySqlCmd.Fill(Ds, SheetName)
             myConn.Close()
-            ' Any failure is swallowed and the function returns Nothing, so callers must check for
-            ' it.
+            ' A failure reaches the caller, and the connection is closed either way.
             Return Ds.Tables(0)
-        Catch ex As Exception
+        Finally
+            If myConn IsNot Nothing Then myConn.Dispose()
         End Try
     End Function
     Public Function TjGetExcelToDataTableBySheet(ByVal FileFullPath As String, ByVal SheetName As String, ByVal fidname As String) As DataTable
         '按一个顶上的字符串，依次分页打印
+        Dim myConn As System.Data.OleDb.OleDbConnection = Nothing
         Try
             Dim fn As String = FileFullPath
             Dim leng As Integer = fn.Length - (fn.LastIndexOf(".") + 1)
@@ -247,18 +250,20 @@ Module Module2
                     SheetName & _
                     "] GROUP BY " & _
                     fidname
-            Dim myConn As New System.Data.OleDb.OleDbConnection(strConn)
+            myConn = New System.Data.OleDb.OleDbConnection(strConn)
             myConn.Open()
             Dim Ds As New DataSet
             Dim mySqlCmd As New System.Data.OleDb.OleDbDataAdapter(tjagd, myConn)
             mySqlCmd.Fill(Ds, SheetName)
             myConn.Close()
             Return Ds.Tables(0)
-        Catch ex As Exception
+        Finally
+            If myConn IsNot Nothing Then myConn.Dispose()
         End Try
     End Function
     Public Function SxGetExcelToDataTableBySheet(ByVal FileFullPath As String, ByVal SheetName As String, ByVal wherst As String) As DataTable
         '根据给定的条件筛选Excel表id，返回filename
+        Dim myConn As System.Data.OleDb.OleDbConnection = Nothing
         Try
             Dim fn As String = FileFullPath
             Dim leng As Integer = fn.Length - (fn.LastIndexOf(".") + 1)
@@ -270,14 +275,15 @@ Module Module2
             ' The query reads the sheet SheetName, which also names the filled table. wherst is
             ' appended as is and must be a complete condition.
             tjagd = "select * from [" & SheetName & "] where " + wherst
-            Dim myConn As New System.Data.OleDb.OleDbConnection(strConn)
+            myConn = New System.Data.OleDb.OleDbConnection(strConn)
             myConn.Open()
             Dim Ds As New DataSet
             Dim mySqlCmd As New System.Data.OleDb.OleDbDataAdapter(tjagd, myConn)
             mySqlCmd.Fill(Ds, SheetName)
             myConn.Close()
             Return Ds.Tables(0)
-        Catch ex As Exception
+        Finally
+            If myConn IsNot Nothing Then myConn.Dispose()
         End Try
     End Function
  
@@ -286,18 +292,19 @@ Module Module2
         Dim leng As Integer = fn.Length - (fn.LastIndexOf(".") + 1)
         Dim fe As String = fn.Substring(fn.LastIndexOf(".") + 1, leng)
         Dim strConn As String
-        ' HDR=YES makes the first sheet row the column names. Unlike the readers above there is no
-        ' Try, so errors reach the caller.
+        ' HDR=YES makes the first sheet row the column names. As in the readers above, errors reach
+        ' the caller and the connection is closed either way.
         If fe = "xls" Or fe = "xls".ToUpper Then strConn = "Provider=Microsoft.Jet.OleDb.4.0;data source=" & FileFullPath & ";Extended Properties='Excel 8.0; HDR=YES; IMEX=1'"
         If fe = "xlsx" Or fe = "xlsx".ToUpper Then strConn = "Provider=Microsoft.Ace.OleDb.12.0;data source=" & FileFullPath & ";Extended Properties='Excel 12.0; HDR=YES; IMEX=1'"
-        Dim myConn As New System.Data.OleDb.OleDbConnection(strConn)
-        myConn.Open()
-        Dim Ds As New DataSet
-        Dim mySqlCmd As New System.Data.OleDb.OleDbDataAdapter( _
-        String.Format("SELECT * FROM [{0}]", SheetName), myConn)
-        mySqlCmd.Fill(Ds, SheetName)
-        myConn.Close()
-        Return Ds.Tables(0)
+        Using myConn As New System.Data.OleDb.OleDbConnection(strConn)
+            myConn.Open()
+            Dim Ds As New DataSet
+            Dim mySqlCmd As New System.Data.OleDb.OleDbDataAdapter( _
+            String.Format("SELECT * FROM [{0}]", SheetName), myConn)
+            mySqlCmd.Fill(Ds, SheetName)
+            myConn.Close()
+            Return Ds.Tables(0)
+        End Using
     End Function
 #Region "设置块存储"
     Public SheetSetting As String = ""
@@ -519,7 +526,6 @@ Module Module2
                 btn = xml.CreateElement("tag")
                 btn.InnerText = obj.tagst
                 tn.AppendChild(btn)
-                coun = coun + 1
                 dxxx.AppendChild(tn)
                 btn = xml.CreateElement("nyr")
                 btn.InnerText = obj.Date

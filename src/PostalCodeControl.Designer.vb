@@ -35,10 +35,10 @@ Partial Class PostalCodeControl
         Me.T6.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.T6.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.T6.Location = New System.Drawing.Point(159, 0)
-        Me.T6.Multiline = True
+        Me.T6.MaxLength = 1
         Me.T6.Name = "T6"
         Me.T6.Size = New System.Drawing.Size(28, 35)
-        Me.T6.TabIndex = 0
+        Me.T6.TabIndex = 5
         Me.T6.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'T5
@@ -46,10 +46,10 @@ Partial Class PostalCodeControl
         Me.T5.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.T5.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.T5.Location = New System.Drawing.Point(126, 0)
-        Me.T5.Multiline = True
+        Me.T5.MaxLength = 1
         Me.T5.Name = "T5"
         Me.T5.Size = New System.Drawing.Size(28, 35)
-        Me.T5.TabIndex = 7
+        Me.T5.TabIndex = 4
         Me.T5.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'T4
@@ -57,10 +57,10 @@ Partial Class PostalCodeControl
         Me.T4.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.T4.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.T4.Location = New System.Drawing.Point(94, 0)
-        Me.T4.Multiline = True
+        Me.T4.MaxLength = 1
         Me.T4.Name = "T4"
         Me.T4.Size = New System.Drawing.Size(28, 35)
-        Me.T4.TabIndex = 8
+        Me.T4.TabIndex = 3
         Me.T4.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'T3
@@ -68,10 +68,10 @@ Partial Class PostalCodeControl
         Me.T3.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.T3.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.T3.Location = New System.Drawing.Point(63, 0)
-        Me.T3.Multiline = True
+        Me.T3.MaxLength = 1
         Me.T3.Name = "T3"
         Me.T3.Size = New System.Drawing.Size(28, 35)
-        Me.T3.TabIndex = 9
+        Me.T3.TabIndex = 2
         Me.T3.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'T2
@@ -79,10 +79,10 @@ Partial Class PostalCodeControl
         Me.T2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.T2.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.T2.Location = New System.Drawing.Point(31, 0)
-        Me.T2.Multiline = True
+        Me.T2.MaxLength = 1
         Me.T2.Name = "T2"
         Me.T2.Size = New System.Drawing.Size(28, 35)
-        Me.T2.TabIndex = 10
+        Me.T2.TabIndex = 1
         Me.T2.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'T1
@@ -90,10 +90,10 @@ Partial Class PostalCodeControl
         Me.T1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.T1.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.T1.Location = New System.Drawing.Point(0, 0)
-        Me.T1.Multiline = True
+        Me.T1.MaxLength = 1
         Me.T1.Name = "T1"
         Me.T1.Size = New System.Drawing.Size(28, 35)
-        Me.T1.TabIndex = 11
+        Me.T1.TabIndex = 0
         Me.T1.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'PostalCodeControl

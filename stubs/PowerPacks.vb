@@ -52,12 +52,16 @@ Namespace Global.Microsoft.VisualBasic.PowerPacks
             _owner = owner
         End Sub
 
+        Public Shadows Sub Add(ByVal item As Shape)
+            item.Container = _owner
+            MyBase.Add(item)
+            _owner.Redraw()
+        End Sub
+
         Public Shadows Sub AddRange(ByVal items() As Shape)
             For Each s As Shape In items
-                s.Container = _owner
                 Add(s)
             Next
-            _owner.Redraw()
         End Sub
     End Class
 

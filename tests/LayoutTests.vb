@@ -173,6 +173,18 @@ Public Class LayoutTests
     End Sub
 
     <Fact>
+    Public Sub PostalCodeBoxesTakeOneDigitEach()
+        UI.Run(Sub()
+                   Dim f As New Form2()
+                   f.Show()
+                   f.FirstCodeLabel.T1.Text = ""
+                   UI.Type(f.FirstCodeLabel.T1, "98" & vbCr)
+                   Assert.Equal("945678", f.FirstCodeLabel.PostalCode)
+                   f.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub FontDialogAppliesOnlyOnOK()
         UI.Run(Sub()
                    Dim f As Form1 = LaidOut()

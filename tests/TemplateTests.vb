@@ -45,6 +45,10 @@ Public Class TemplateTests
                    f.Panemb.Controls.Add(e)
                    Dim before As String() = Objects(f)
                    Assert.Equal(New String() {"B002", "C" & UI.FileName, "D001"}, {b.Tag, c.Tag, d.Tag})
+                   Dim bg As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".jpg")
+                   IO.File.Copy(IO.Path.Combine(Application.StartupPath, "tp.jpg"), bg)
+                   UI.FileName = bg
+                   f.Butrec.PerformClick()
                    Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xkm")
                    UI.FileName = path
                    f.TButlsave.PerformClick()
@@ -72,6 +76,14 @@ Public Class TemplateTests
                    Assert.Equal(10D, f.HjgNumericUpDown.Value)
                    Assert.Equal(1, f.Comcol.SelectedIndex)
                    Assert.Equal("744300", f.Panemb.Controls.OfType(Of PostalCodeControl)().Single().PostalCode)
+                   Assert.NotNull(f.Panemb.BackgroundImage)
+                   ' A background that cannot be read stops the load with a message.
+                   IO.File.WriteAllText(bg, "x")
+                   Dim n As Integer = UI.Messages.Count
+                   UI.FileName = path
+                   f.TemplateButton.PerformClick()
+                   UI.FileName = Nothing
+                   Assert.Equal(n + 1, UI.Messages.Count)
                End Sub)
     End Sub
 

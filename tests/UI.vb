@@ -103,6 +103,16 @@ Public Class UI
         Return o.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(o, args)
     End Function
 
+    ''' <summary>Types the text into a control as the keyboard would, a key down and a character each.</summary>
+    Public Shared Sub Type(ByVal c As Control, ByVal text As String)
+        For Each ch As Char In text
+            For Each msg As Integer In {&H100, &H102}
+                Dim m As Message = Message.Create(c.Handle, msg, New IntPtr(AscW(ch)), IntPtr.Zero)
+                Invoke(c, "WndProc", m)
+            Next
+        Next
+    End Sub
+
     ''' <summary>Raises a mouse event on a control, as a press, a move or a release there would.</summary>
     Public Shared Sub Mouse(ByVal c As Control, ByVal what As String, ByVal x As Integer, ByVal y As Integer)
         Dim e As New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)
