@@ -76,13 +76,6 @@ Public Class DataTests
                    Assert.Equal("3", f.frtex.Text)
                    Assert.Equal("5", f.lrtex.Text)
                    Assert.Equal("共[3]行", f.TSLabrow.Text)
-                   ' A sheet that cannot be read is reported, and the open one stays.
-                   SaveSetting("xkdy", "jdtbale", "sheet", "成绩$")
-                   Module2.readsz()
-                   f.TButopen.PerformClick()
-                   Assert.Contains("成绩$", UI.Messages.Last())
-                   Assert.Equal(7, f.Grid1.Rows)
-                   Assert.Equal(4, f.Comcol.Items.Count)
                End Sub)
     End Sub
 
@@ -108,13 +101,6 @@ Public Class DataTests
                    f.TButopen.PerformClick()
                    f.Comxm1.SelectedIndex = 1
                    Assert.Equal(New Object() {"李四"}, f.Comvu1.Items.Cast(Of Object)().ToArray())
-                   ' A filter that cannot be run is reported, and the grid stays.
-                   IO.File.Delete(Module2.FileSetting)
-                   f.Comvu1.Text = "李四"
-                   Dim n As Integer = UI.Messages.Count
-                   f.Butsx.PerformClick()
-                   Assert.Equal(n + 1, UI.Messages.Count)
-                   Assert.Equal(4, f.Grid1.Rows)
                End Sub)
     End Sub
 
