@@ -186,8 +186,8 @@ Partial Public Class Form1
                 Dim plp As New Point(0, ctrol.Top + picRulerW.Height)
                 XPositionLabel.Location = ppl
                 YPositionLabel.Location = plp
-                Me.Texleft.Text = xstommX(ctrol.Left)
-                Me.Textop.Text = xstommY(ctrol.Top)
+                Me.Texleft.Text = PixelToMmX(ctrol.Left)
+                Me.Textop.Text = PixelToMmY(ctrol.Top)
                 If TabControl2.SelectedIndex = 0 Then
                     Rec1.Left = 0
                     Rec1.Visible = False
@@ -215,10 +215,10 @@ Partial Public Class Form1
             Rec1.Top = ACrol.Top - Rec1.Height
             Rec1.Visible = True
         End If
-        Texleft.Text = xstommX(ACrol.Left)
-        Textop.Text = xstommY(ACrol.Top)
-        STexw.Text = xstommX(ACrol.Width)
-        STexh.Text = xstommY(ACrol.Height)
+        Texleft.Text = PixelToMmX(ACrol.Left)
+        Textop.Text = PixelToMmY(ACrol.Top)
+        STexw.Text = PixelToMmX(ACrol.Width)
+        STexh.Text = PixelToMmY(ACrol.Height)
         Slfsize.Text = ACrol.Font.Size
         FontNameLabel.Text = ACrol.Font.Name
         _selectedX = ACrol.Left
@@ -230,14 +230,14 @@ Partial Public Class Form1
         Gropho.Enabled = False
         LeftAlignButton.Checked = False
         CenterAlignButton.Checked = False
-        RdqToolbarButton.Checked = False
+        RightAlignButton.Checked = False
         TButuline.Checked = False
         If whodxs = "C" Then
-            Gropic.Enabled = True : DxStatusLabel.Text = "图片 " & ACrol.Tag
+            Gropic.Enabled = True : ObjectStatusLabel.Text = "图片 " & ACrol.Tag
         ElseIf whodxs = "D" Then
-            Gropho.Enabled = True : DxStatusLabel.Text = "照片 " & ACrol.Tag
+            Gropho.Enabled = True : ObjectStatusLabel.Text = "照片 " & ACrol.Tag
         ElseIf whodxs = "B" Then
-            DxStatusLabel.Text = "填充文本 " & ACrol.Tag
+            ObjectStatusLabel.Text = "填充文本 " & ACrol.Tag
             ' AccessibleDescription holds the alignment. Empty or "L" means left, "C" centre and
             ' "R" right; any other value leaves all three buttons unchecked.
             If ACrol.AccessibleDescription = "" Or ACrol.AccessibleDescription = "L" Then
@@ -245,18 +245,18 @@ Partial Public Class Form1
             ElseIf ACrol.AccessibleDescription = "C" Then
                 CenterAlignButton.Checked = True
             ElseIf ACrol.AccessibleDescription = "R" Then
-                RdqToolbarButton.Checked = True
+                RightAlignButton.Checked = True
             End If
             ' Only fill-in and fixed text carry the underline flag. Other kinds leave the button
             ' unchecked from the reset above.
             TButuline.Checked = tftobe(ACrol.AccessibleName)
         ElseIf whodxs = "A" Then
-            DxStatusLabel.Text = "固定文本 " & ACrol.Tag
+            ObjectStatusLabel.Text = "固定文本 " & ACrol.Tag
             TButuline.Checked = tftobe(ACrol.AccessibleName)
         ElseIf whodxs = "E" Then
-            DxStatusLabel.Text = "邮政编码 " & ACrol.Tag
+            ObjectStatusLabel.Text = "邮政编码 " & ACrol.Tag
         Else
-            DxStatusLabel.Text = "对象错误！"
+            ObjectStatusLabel.Text = "对象错误！"
         End If
     End Sub
     Public Function tftobe(ByVal tf As String) As Boolean
@@ -275,10 +275,10 @@ Partial Public Class Form1
     Private Sub Texleft_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Texleft.Leave
         topleft()
     End Sub
-    Private Function xstommX(ByVal x As Single)
+    Private Function PixelToMmX(ByVal x As Single)
         Return Int(x / _canvasWidth * _pageWidth)
     End Function
-    Private Function xstommY(ByVal y As Single)
+    Private Function PixelToMmY(ByVal y As Single)
         Return Int(y / _canvasHeight * _pageHeight)
     End Function
     Private Function MmToPixelX(ByVal mmx As Single)
@@ -320,8 +320,8 @@ Partial Public Class Form1
             Dim lt As Integer = ACrol.Left + MmToPixelX(x)
             If lt < 0 Then Exit Sub
             If lt + ACrol.Width < _canvasWidth And lt > 0 Then ACrol.Left = lt
-            Texleft.Text = xstommX(ACrol.Left)
-            Textop.Text = xstommY(ACrol.Top)
+            Texleft.Text = PixelToMmX(ACrol.Left)
+            Textop.Text = PixelToMmY(ACrol.Top)
         Catch ex As Exception
         End Try
     End Sub
@@ -330,8 +330,8 @@ Partial Public Class Form1
             Dim tp As Integer = ACrol.Top + MmToPixelY(y)
             If tp < 0 Then Exit Sub
             If tp + ACrol.Height < _canvasHeight And tp > 0 Then ACrol.Top = tp
-            Texleft.Text = xstommX(ACrol.Left)
-            Textop.Text = xstommY(ACrol.Top)
+            Texleft.Text = PixelToMmX(ACrol.Left)
+            Textop.Text = PixelToMmY(ACrol.Top)
         Catch ex As Exception
         End Try
     End Sub
@@ -344,8 +344,8 @@ Partial Public Class Form1
             Dim lt As Integer = ACrol.Width + MmToPixelX(x)
             If lt < 0 Then Exit Sub
             If ACrol.Left + lt < _canvasWidth And lt > 5 Then ACrol.Width = lt
-            STexw.Text = xstommX(ACrol.Width)
-            STexh.Text = xstommY(ACrol.Height)
+            STexw.Text = PixelToMmX(ACrol.Width)
+            STexh.Text = PixelToMmY(ACrol.Height)
         Catch ex As Exception
         End Try
     End Sub
@@ -357,8 +357,8 @@ Partial Public Class Form1
             Dim tp As Integer = ACrol.Height + MmToPixelY(y)
             If tp < 0 Then Exit Sub
             If ACrol.Top + tp < _canvasHeight And tp > 5 Then ACrol.Height = tp
-            STexw.Text = xstommX(ACrol.Width)
-            STexh.Text = xstommY(ACrol.Height)
+            STexw.Text = PixelToMmX(ACrol.Width)
+            STexh.Text = PixelToMmY(ACrol.Height)
         Catch ex As Exception
         End Try
     End Sub

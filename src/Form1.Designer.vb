@@ -20,9 +20,9 @@ Partial Class Form1
         Me.Butymset = New System.Windows.Forms.Button
         Me.Label10 = New System.Windows.Forms.Label
         Me.NUscot = New System.Windows.Forms.NumericUpDown
-        Me.SjgNumericUpDown = New System.Windows.Forms.NumericUpDown
-        Me.HjgNumericUpDown = New System.Windows.Forms.NumericUpDown
-        Me.HcotNumericUpDown = New System.Windows.Forms.NumericUpDown
+        Me.VerticalGapNumericUpDown = New System.Windows.Forms.NumericUpDown
+        Me.HorizontalGapNumericUpDown = New System.Windows.Forms.NumericUpDown
+        Me.CardsPerRowNumericUpDown = New System.Windows.Forms.NumericUpDown
         Me.Label9 = New System.Windows.Forms.Label
         Me.Label5 = New System.Windows.Forms.Label
         Me.Gropho = New System.Windows.Forms.GroupBox
@@ -40,13 +40,13 @@ Partial Class Form1
         Me.Labph = New System.Windows.Forms.Label
         Me.ObjectGroupBox = New System.Windows.Forms.GroupBox
         Me.Butrec = New System.Windows.Forms.Button
-        Me.YzbmButton = New System.Windows.Forms.Button
+        Me.PostalCodeHelpButton = New System.Windows.Forms.Button
         Me.Butbp = New System.Windows.Forms.Button
         Me.Butgp = New System.Windows.Forms.Button
         Me.Butbt = New System.Windows.Forms.Button
         Me.Butgt = New System.Windows.Forms.Button
         Me.Grsize = New System.Windows.Forms.GroupBox
-        Me.WzRadioButton = New System.Windows.Forms.RadioButton
+        Me.PositionRadioButton = New System.Windows.Forms.RadioButton
         Me.Raddx = New System.Windows.Forms.RadioButton
         Me.Butleft = New System.Windows.Forms.Button
         Me.Butright = New System.Windows.Forms.Button
@@ -75,17 +75,17 @@ Partial Class Form1
         Me.Butcol = New System.Windows.Forms.Button
         Me.Chectline = New System.Windows.Forms.CheckBox
         Me.GroupBox5 = New System.Windows.Forms.GroupBox
-        Me.GdFkCheckBox = New System.Windows.Forms.CheckBox
+        Me.FixedTextBorderCheckBox = New System.Windows.Forms.CheckBox
         Me.GroupBox4 = New System.Windows.Forms.GroupBox
         Me.Chetcfk = New System.Windows.Forms.CheckBox
         Me.GroupBox3 = New System.Windows.Forms.GroupBox
         Me.Label8 = New System.Windows.Forms.Label
-        Me.DwNumericUpDown = New System.Windows.Forms.NumericUpDown
+        Me.StepNumericUpDown = New System.Windows.Forms.NumericUpDown
         Me.Groym = New System.Windows.Forms.GroupBox
         Me.Cheyb = New System.Windows.Forms.CheckBox
         Me.Groacrow = New System.Windows.Forms.GroupBox
         Me.Label2 = New System.Windows.Forms.Label
-        Me.HeaderRowCounter = New System.Windows.Forms.NumericUpDown
+        Me.PreviewRowNumericUpDown = New System.Windows.Forms.NumericUpDown
         Me.Grombset = New System.Windows.Forms.GroupBox
         Me.Chemb2 = New System.Windows.Forms.CheckBox
         Me.picTemph1 = New System.Windows.Forms.PictureBox
@@ -150,7 +150,7 @@ Partial Class Form1
         Me.ToolStripStatusLabel1 = New System.Windows.Forms.ToolStripStatusLabel
         Me.Labphopht = New System.Windows.Forms.ToolStripStatusLabel
         Me.ToolStripStatusLabel3 = New System.Windows.Forms.ToolStripStatusLabel
-        Me.DxStatusLabel = New System.Windows.Forms.ToolStripStatusLabel
+        Me.ObjectStatusLabel = New System.Windows.Forms.ToolStripStatusLabel
         Me.sylLabe = New System.Windows.Forms.ToolStripStatusLabel
         Me.dailog = New System.Windows.Forms.FolderBrowserDialog
         Me.FontPicker = New System.Windows.Forms.FontDialog
@@ -180,7 +180,7 @@ Partial Class Form1
         Me.TButcolor = New System.Windows.Forms.ToolStripButton
         Me.LeftAlignButton = New System.Windows.Forms.ToolStripButton
         Me.CenterAlignButton = New System.Windows.Forms.ToolStripButton
-        Me.RdqToolbarButton = New System.Windows.Forms.ToolStripButton
+        Me.RightAlignButton = New System.Windows.Forms.ToolStripButton
         Me.ToolStripSeparator7 = New System.Windows.Forms.ToolStripSeparator
         Me.ToolStripLabel4 = New System.Windows.Forms.ToolStripLabel
         Me.STexh = New System.Windows.Forms.ToolStripTextBox
@@ -204,9 +204,9 @@ Partial Class Form1
         Me.TabPage6.SuspendLayout()
         Me.Groymset.SuspendLayout()
         CType(Me.NUscot, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.SjgNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.HjgNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.HcotNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.VerticalGapNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.HorizontalGapNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.CardsPerRowNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.Gropho.SuspendLayout()
         Me.ItemContextMenu.SuspendLayout()
         Me.Gropic.SuspendLayout()
@@ -224,10 +224,10 @@ Partial Class Form1
         Me.GroupBox5.SuspendLayout()
         Me.GroupBox4.SuspendLayout()
         Me.GroupBox3.SuspendLayout()
-        CType(Me.DwNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.StepNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.Groym.SuspendLayout()
         Me.Groacrow.SuspendLayout()
-        CType(Me.HeaderRowCounter, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PreviewRowNumericUpDown, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.Grombset.SuspendLayout()
         CType(Me.picTemph1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.picTemph, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -296,9 +296,9 @@ Partial Class Form1
         Me.Groymset.Controls.Add(Me.Butymset)
         Me.Groymset.Controls.Add(Me.Label10)
         Me.Groymset.Controls.Add(Me.NUscot)
-        Me.Groymset.Controls.Add(Me.SjgNumericUpDown)
-        Me.Groymset.Controls.Add(Me.HjgNumericUpDown)
-        Me.Groymset.Controls.Add(Me.HcotNumericUpDown)
+        Me.Groymset.Controls.Add(Me.VerticalGapNumericUpDown)
+        Me.Groymset.Controls.Add(Me.HorizontalGapNumericUpDown)
+        Me.Groymset.Controls.Add(Me.CardsPerRowNumericUpDown)
         Me.Groymset.Controls.Add(Me.Label9)
         Me.Groymset.Controls.Add(Me.Label5)
         resources.ApplyResources(Me.Groymset, "Groymset")
@@ -351,23 +351,23 @@ Partial Class Form1
         Me.ToolTip1.SetToolTip(Me.NUscot, resources.GetString("NUscot.ToolTip"))
         Me.NUscot.Value = New Decimal(New Integer() {1, 0, 0, 0})
         '
-        'SjgNumericUpDown
+        'VerticalGapNumericUpDown
         '
-        resources.ApplyResources(Me.SjgNumericUpDown, "NUsjg")
-        Me.SjgNumericUpDown.Name = "NUsjg"
+        resources.ApplyResources(Me.VerticalGapNumericUpDown, "NUsjg")
+        Me.VerticalGapNumericUpDown.Name = "NUsjg"
         '
-        'HjgNumericUpDown
+        'HorizontalGapNumericUpDown
         '
-        resources.ApplyResources(Me.HjgNumericUpDown, "NUhjg")
-        Me.HjgNumericUpDown.Name = "NUhjg"
+        resources.ApplyResources(Me.HorizontalGapNumericUpDown, "NUhjg")
+        Me.HorizontalGapNumericUpDown.Name = "NUhjg"
         '
-        'HcotNumericUpDown
+        'CardsPerRowNumericUpDown
         '
-        resources.ApplyResources(Me.HcotNumericUpDown, "NUhcot")
-        Me.HcotNumericUpDown.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
-        Me.HcotNumericUpDown.Name = "NUhcot"
-        Me.ToolTip1.SetToolTip(Me.HcotNumericUpDown, resources.GetString("NUhcot.ToolTip"))
-        Me.HcotNumericUpDown.Value = New Decimal(New Integer() {1, 0, 0, 0})
+        resources.ApplyResources(Me.CardsPerRowNumericUpDown, "NUhcot")
+        Me.CardsPerRowNumericUpDown.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.CardsPerRowNumericUpDown.Name = "NUhcot"
+        Me.ToolTip1.SetToolTip(Me.CardsPerRowNumericUpDown, resources.GetString("NUhcot.ToolTip"))
+        Me.CardsPerRowNumericUpDown.Value = New Decimal(New Integer() {1, 0, 0, 0})
         '
         'Label9
         '
@@ -473,7 +473,7 @@ Partial Class Form1
         'ObjectGroupBox
         '
         Me.ObjectGroupBox.Controls.Add(Me.Butrec)
-        Me.ObjectGroupBox.Controls.Add(Me.YzbmButton)
+        Me.ObjectGroupBox.Controls.Add(Me.PostalCodeHelpButton)
         Me.ObjectGroupBox.Controls.Add(Me.Butbp)
         Me.ObjectGroupBox.Controls.Add(Me.Butgp)
         Me.ObjectGroupBox.Controls.Add(Me.Butbt)
@@ -492,13 +492,13 @@ Partial Class Form1
         Me.ToolTip1.SetToolTip(Me.Butrec, resources.GetString("Butrec.ToolTip"))
         Me.Butrec.UseVisualStyleBackColor = True
         '
-        'YzbmButton
+        'PostalCodeHelpButton
         '
-        resources.ApplyResources(Me.YzbmButton, "Buyzbm")
-        Me.YzbmButton.Name = "Buyzbm"
-        Me.YzbmButton.TabStop = False
-        Me.ToolTip1.SetToolTip(Me.YzbmButton, resources.GetString("Buyzbm.ToolTip"))
-        Me.YzbmButton.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.PostalCodeHelpButton, "Buyzbm")
+        Me.PostalCodeHelpButton.Name = "Buyzbm"
+        Me.PostalCodeHelpButton.TabStop = False
+        Me.ToolTip1.SetToolTip(Me.PostalCodeHelpButton, resources.GetString("Buyzbm.ToolTip"))
+        Me.PostalCodeHelpButton.UseVisualStyleBackColor = True
         '
         'Butbp
         '
@@ -535,7 +535,7 @@ Partial Class Form1
         '
         'Grsize
         '
-        Me.Grsize.Controls.Add(Me.WzRadioButton)
+        Me.Grsize.Controls.Add(Me.PositionRadioButton)
         Me.Grsize.Controls.Add(Me.Raddx)
         Me.Grsize.Controls.Add(Me.Butleft)
         Me.Grsize.Controls.Add(Me.Butright)
@@ -545,11 +545,11 @@ Partial Class Form1
         Me.Grsize.Name = "Grsize"
         Me.Grsize.TabStop = False
         '
-        'WzRadioButton
+        'PositionRadioButton
         '
-        resources.ApplyResources(Me.WzRadioButton, "Radwz")
-        Me.WzRadioButton.Name = "Radwz"
-        Me.WzRadioButton.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.PositionRadioButton, "Radwz")
+        Me.PositionRadioButton.Name = "Radwz"
+        Me.PositionRadioButton.UseVisualStyleBackColor = True
         '
         'Raddx
         '
@@ -764,16 +764,16 @@ Partial Class Form1
         '
         'GroupBox5
         '
-        Me.GroupBox5.Controls.Add(Me.GdFkCheckBox)
+        Me.GroupBox5.Controls.Add(Me.FixedTextBorderCheckBox)
         resources.ApplyResources(Me.GroupBox5, "GroupBox5")
         Me.GroupBox5.Name = "GroupBox5"
         Me.GroupBox5.TabStop = False
         '
-        'GdFkCheckBox
+        'FixedTextBorderCheckBox
         '
-        resources.ApplyResources(Me.GdFkCheckBox, "Chegdfk")
-        Me.GdFkCheckBox.Name = "Chegdfk"
-        Me.GdFkCheckBox.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.FixedTextBorderCheckBox, "Chegdfk")
+        Me.FixedTextBorderCheckBox.Name = "Chegdfk"
+        Me.FixedTextBorderCheckBox.UseVisualStyleBackColor = True
         '
         'GroupBox4
         '
@@ -791,7 +791,7 @@ Partial Class Form1
         'GroupBox3
         '
         Me.GroupBox3.Controls.Add(Me.Label8)
-        Me.GroupBox3.Controls.Add(Me.DwNumericUpDown)
+        Me.GroupBox3.Controls.Add(Me.StepNumericUpDown)
         resources.ApplyResources(Me.GroupBox3, "GroupBox3")
         Me.GroupBox3.Name = "GroupBox3"
         Me.GroupBox3.TabStop = False
@@ -801,13 +801,13 @@ Partial Class Form1
         resources.ApplyResources(Me.Label8, "Label8")
         Me.Label8.Name = "Label8"
         '
-        'DwNumericUpDown
+        'StepNumericUpDown
         '
-        resources.ApplyResources(Me.DwNumericUpDown, "NDdw")
-        Me.DwNumericUpDown.Maximum = New Decimal(New Integer() {5, 0, 0, 0})
-        Me.DwNumericUpDown.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
-        Me.DwNumericUpDown.Name = "NDdw"
-        Me.DwNumericUpDown.Value = New Decimal(New Integer() {1, 0, 0, 0})
+        resources.ApplyResources(Me.StepNumericUpDown, "NDdw")
+        Me.StepNumericUpDown.Maximum = New Decimal(New Integer() {5, 0, 0, 0})
+        Me.StepNumericUpDown.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.StepNumericUpDown.Name = "NDdw"
+        Me.StepNumericUpDown.Value = New Decimal(New Integer() {1, 0, 0, 0})
         '
         'Groym
         '
@@ -825,7 +825,7 @@ Partial Class Form1
         'Groacrow
         '
         Me.Groacrow.Controls.Add(Me.Label2)
-        Me.Groacrow.Controls.Add(Me.HeaderRowCounter)
+        Me.Groacrow.Controls.Add(Me.PreviewRowNumericUpDown)
         resources.ApplyResources(Me.Groacrow, "Groacrow")
         Me.Groacrow.Name = "Groacrow"
         Me.Groacrow.TabStop = False
@@ -835,12 +835,12 @@ Partial Class Form1
         resources.ApplyResources(Me.Label2, "Label2")
         Me.Label2.Name = "Label2"
         '
-        'HeaderRowCounter
+        'PreviewRowNumericUpDown
         '
-        resources.ApplyResources(Me.HeaderRowCounter, "Numtcrow")
-        Me.HeaderRowCounter.Minimum = New Decimal(New Integer() {2, 0, 0, 0})
-        Me.HeaderRowCounter.Name = "Numtcrow"
-        Me.HeaderRowCounter.Value = New Decimal(New Integer() {2, 0, 0, 0})
+        resources.ApplyResources(Me.PreviewRowNumericUpDown, "Numtcrow")
+        Me.PreviewRowNumericUpDown.Minimum = New Decimal(New Integer() {2, 0, 0, 0})
+        Me.PreviewRowNumericUpDown.Name = "Numtcrow"
+        Me.PreviewRowNumericUpDown.Value = New Decimal(New Integer() {2, 0, 0, 0})
         '
         'Grombset
         '
@@ -1196,7 +1196,7 @@ Partial Class Form1
         '
         'StatusStrip1
         '
-        Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel2, Me.ToLab1, Me.labpath, Me.ToolStripStatusLabel1, Me.Labphopht, Me.ToolStripStatusLabel3, Me.DxStatusLabel, Me.sylLabe})
+        Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripStatusLabel2, Me.ToLab1, Me.labpath, Me.ToolStripStatusLabel1, Me.Labphopht, Me.ToolStripStatusLabel3, Me.ObjectStatusLabel, Me.sylLabe})
         resources.ApplyResources(Me.StatusStrip1, "StatusStrip1")
         Me.StatusStrip1.Name = "StatusStrip1"
         '
@@ -1232,11 +1232,11 @@ Partial Class Form1
         Me.ToolStripStatusLabel3.Name = "ToolStripStatusLabel3"
         resources.ApplyResources(Me.ToolStripStatusLabel3, "ToolStripStatusLabel3")
         '
-        'DxStatusLabel
+        'ObjectStatusLabel
         '
-        Me.DxStatusLabel.ForeColor = System.Drawing.SystemColors.ActiveCaption
-        Me.DxStatusLabel.Name = "Labdxxx"
-        resources.ApplyResources(Me.DxStatusLabel, "Labdxxx")
+        Me.ObjectStatusLabel.ForeColor = System.Drawing.SystemColors.ActiveCaption
+        Me.ObjectStatusLabel.Name = "Labdxxx"
+        resources.ApplyResources(Me.ObjectStatusLabel, "Labdxxx")
         '
         'sylLabe
         '
@@ -1254,7 +1254,7 @@ Partial Class Form1
         '
         'ToolStrip1
         '
-        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TButopen, Me.TemplateButton, Me.TButnew, Me.TButsave, Me.TButlsave, Me.ToolStripSeparator3, Me.TButprint, Me.TButbrowe, Me.ToolStripSeparator4, Me.TButcopy, Me.TButpase, Me.TButcut, Me.ToolStripSeparator6, Me.Slfont, Me.FontNameLabel, Me.Slfsize, Me.BoldButton, Me.ItalicButton, Me.TButuline, Me.TButcolor, Me.LeftAlignButton, Me.CenterAlignButton, Me.RdqToolbarButton, Me.ToolStripSeparator7, Me.ToolStripLabel4, Me.STexh, Me.ToolStripLabel5, Me.STexw, Me.ToolStripLabel2, Me.Texleft, Me.ToolStripLabel3, Me.Textop, Me.Lamous, Me.TLabel1, Me.frtex, Me.ToolStripLabel1, Me.lrtex, Me.TSLabrow})
+        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TButopen, Me.TemplateButton, Me.TButnew, Me.TButsave, Me.TButlsave, Me.ToolStripSeparator3, Me.TButprint, Me.TButbrowe, Me.ToolStripSeparator4, Me.TButcopy, Me.TButpase, Me.TButcut, Me.ToolStripSeparator6, Me.Slfont, Me.FontNameLabel, Me.Slfsize, Me.BoldButton, Me.ItalicButton, Me.TButuline, Me.TButcolor, Me.LeftAlignButton, Me.CenterAlignButton, Me.RightAlignButton, Me.ToolStripSeparator7, Me.ToolStripLabel4, Me.STexh, Me.ToolStripLabel5, Me.STexw, Me.ToolStripLabel2, Me.Texleft, Me.ToolStripLabel3, Me.Textop, Me.Lamous, Me.TLabel1, Me.frtex, Me.ToolStripLabel1, Me.lrtex, Me.TSLabrow})
         resources.ApplyResources(Me.ToolStrip1, "ToolStrip1")
         Me.ToolStrip1.Name = "ToolStrip1"
         '
@@ -1391,11 +1391,11 @@ Partial Class Form1
         resources.ApplyResources(Me.CenterAlignButton, "TButCdq")
         Me.CenterAlignButton.Name = "TButCdq"
         '
-        'RdqToolbarButton
+        'RightAlignButton
         '
-        Me.RdqToolbarButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        resources.ApplyResources(Me.RdqToolbarButton, "TButRdq")
-        Me.RdqToolbarButton.Name = "TButRdq"
+        Me.RightAlignButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        resources.ApplyResources(Me.RightAlignButton, "TButRdq")
+        Me.RightAlignButton.Name = "TButRdq"
         '
         'ToolStripSeparator7
         '
@@ -1496,9 +1496,9 @@ Partial Class Form1
         Me.Groymset.ResumeLayout(False)
         Me.Groymset.PerformLayout()
         CType(Me.NUscot, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.SjgNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.HjgNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.HcotNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.VerticalGapNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.HorizontalGapNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.CardsPerRowNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
         Me.Gropho.ResumeLayout(False)
         Me.Gropho.PerformLayout()
         Me.ItemContextMenu.ResumeLayout(False)
@@ -1520,11 +1520,11 @@ Partial Class Form1
         Me.GroupBox5.ResumeLayout(False)
         Me.GroupBox4.ResumeLayout(False)
         Me.GroupBox3.ResumeLayout(False)
-        CType(Me.DwNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.StepNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
         Me.Groym.ResumeLayout(False)
         Me.Groym.PerformLayout()
         Me.Groacrow.ResumeLayout(False)
-        CType(Me.HeaderRowCounter, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PreviewRowNumericUpDown, System.ComponentModel.ISupportInitialize).EndInit()
         Me.Grombset.ResumeLayout(False)
         CType(Me.picTemph1, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.picTemph, System.ComponentModel.ISupportInitialize).EndInit()

@@ -10,7 +10,7 @@ Partial Class Form1
     Friend WithEvents Labph As System.Windows.Forms.Label
     Friend WithEvents Gropho As System.Windows.Forms.GroupBox
     Friend WithEvents Labphopht As System.Windows.Forms.ToolStripStatusLabel
-    Friend WithEvents DxStatusLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ObjectStatusLabel As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents ToolStripStatusLabel2 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents ToolStripStatusLabel3 As System.Windows.Forms.ToolStripStatusLabel
@@ -28,31 +28,31 @@ Partial Class Form1
     Friend WithEvents Butphotest As System.Windows.Forms.Button
     Friend WithEvents Groacrow As System.Windows.Forms.GroupBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents HeaderRowCounter As System.Windows.Forms.NumericUpDown
+    Friend WithEvents PreviewRowNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents Groym As System.Windows.Forms.GroupBox
     Friend WithEvents Cheyb As System.Windows.Forms.CheckBox
     Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
     Friend WithEvents Label8 As System.Windows.Forms.Label
-    Friend WithEvents DwNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents WzRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents StepNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents PositionRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents Raddx As System.Windows.Forms.RadioButton
-    Friend WithEvents RdqToolbarButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RightAlignButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
     Friend WithEvents Chetcfk As System.Windows.Forms.CheckBox
     Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
-    Friend WithEvents GdFkCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents FixedTextBorderCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents Groymset As System.Windows.Forms.GroupBox
     Friend WithEvents Label9 As System.Windows.Forms.Label
     Friend WithEvents Label5 As System.Windows.Forms.Label
     Friend WithEvents NUscot As System.Windows.Forms.NumericUpDown
-    Friend WithEvents HcotNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CardsPerRowNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents Label10 As System.Windows.Forms.Label
-    Friend WithEvents SjgNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents HjgNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents VerticalGapNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents HorizontalGapNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents NUpbutm As System.Windows.Forms.NumericUpDown
     Friend WithEvents NUpleft As System.Windows.Forms.NumericUpDown
     Friend WithEvents NUpright As System.Windows.Forms.NumericUpDown
-    Friend WithEvents YzbmButton As System.Windows.Forms.Button
+    Friend WithEvents PostalCodeHelpButton As System.Windows.Forms.Button
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents Butymset As System.Windows.Forms.Button
     Friend WithEvents Texcah As System.Windows.Forms.TextBox

@@ -42,7 +42,7 @@ Partial Public Class Form1
                 Comcol.Items.Add(Grid1.Cell(1, i).Text)
                 Comxm1.Items.Add(Grid1.Cell(1, i).Text)
                 Comtj.Items.Add(Grid1.Cell(1, i).Text)
-                ' This "index.name" form is parsed back in ConMen_ItemClicked, so the number must
+                ' This "index.name" form is parsed back in ItemContextMenu_ItemClicked, so the number must
                 ' stay before the dot.
                 ItemContextMenu.Items.Add(CStr(i) + "." + Grid1.Cell(1, i).Text)
             Next
@@ -73,7 +73,7 @@ Partial Public Class Form1
 
     Private Sub Butright_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butright.Click
         Dim di As Integer
-        di = DwNumericUpDown.Value
+        di = StepNumericUpDown.Value
         ' Steps outside 1 to 5 are reset to 1; all four arrow buttons use the same clamp.
         If di > 5 Or di < 1 Then
             di = 1
@@ -88,7 +88,7 @@ Partial Public Class Form1
 
     Private Sub Butleft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butleft.Click
         Dim di As Integer
-        di = DwNumericUpDown.Value
+        di = StepNumericUpDown.Value
         If di > 5 Or di < 1 Then
             di = 1
         End If
@@ -101,7 +101,7 @@ Partial Public Class Form1
 
     Private Sub Buttop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Buttop.Click
         Dim di As Integer
-        di = DwNumericUpDown.Value
+        di = StepNumericUpDown.Value
         If di > 5 Or di < 1 Then
             di = 1
         End If
@@ -116,7 +116,7 @@ Partial Public Class Form1
 
     Private Sub Butboot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butboot.Click
         Dim di As Integer
-        di = DwNumericUpDown.Value
+        di = StepNumericUpDown.Value
         If di > 5 Or di < 1 Then
             di = 1
         End If
@@ -292,7 +292,7 @@ Partial Public Class Form1
         Return dirt + kmz
     End Function
 
-    Private Sub Comkzm_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExtensionComboBox.SelectedIndexChanged
+    Private Sub ExtensionComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExtensionComboBox.SelectedIndexChanged
         Labphopht.Text = getphopht()
     End Sub
 
@@ -304,15 +304,14 @@ Partial Public Class Form1
     ''' Menu items read "column.name". The part before the first dot is the grid column index written
     ''' into the selected object's tag.
     ''' </summary>
-    Private Sub ConMen_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ItemContextMenu.ItemClicked
+    Private Sub ItemContextMenu_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ItemContextMenu.ItemClicked
         Dim items As String = e.ClickedItem.Text
         Dim po As Integer = items.IndexOf(".")
         Dim col1 As String = ""
         Dim col2 As String = ""
         Dim bm As String = ""
-        ' The preview row _headerRowCount must be a data row, so it has to stay below Grid1.Rows -
-        ' 1.
-        If _headerRowCount > Grid1.Rows - 1 Then
+        ' _previewRow must be a data row, so it has to stay below Grid1.Rows - 1.
+        If _previewRow > Grid1.Rows - 1 Then
             MsgBox("填充项设置错误！，请在软件左下角，点击[设置]进入设置选项卡，在填充对象显示 中设置一个小于数据表中总行数的值。")
             Exit Sub
         End If
@@ -328,22 +327,22 @@ Partial Public Class Form1
             If whodx(ACrol.Tag) = "B" Then
                 ACrol.Tag = intotag(Val(col1), ACrol.Tag)
                 If Val(col1) >= 0 Then
-                    ' The label previews the value from row _headerRowCount of the chosen column.
-                    ACrol.Text = Grid1.Cell(_headerRowCount, Val(col1)).Text
+                    ' The label previews the value from row _previewRow of the chosen column.
+                    ACrol.Text = Grid1.Cell(_previewRow, Val(col1)).Text
                 End If
             End If
             If whodx(ACrol.Tag) = "E" Then
                 ACrol.Tag = intotag(Val(col1), ACrol.Tag)
                 Dim myyzbm As Object = CType(ACrol, PostalCodeControl)
                 If Val(col1) >= 0 Then
-                    bm = Grid1.Cell(_headerRowCount, Val(col1)).Text
+                    bm = Grid1.Cell(_previewRow, Val(col1)).Text
                     myyzbm.PostalCode = bm
                 End If
             End If
         End If
     End Sub
 
-    Private Sub Buyzbm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles YzbmButton.Click
+    Private Sub PostalCodeHelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PostalCodeHelpButton.Click
         Dim path As String = Application.StartupPath
         If path.Last <> IO.Path.DirectorySeparatorChar Then
             path += IO.Path.DirectorySeparatorChar
@@ -382,7 +381,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Grogj_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles ObjectGroupBox.Enter
+    Private Sub ObjectGroupBox_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles ObjectGroupBox.Enter
 
     End Sub
 
@@ -454,27 +453,27 @@ Partial Public Class Form1
             GroupBox1.Enabled = True
             Texw.Text = LoadedPageLayout.PageWidth
             Texh.Text = LoadedPageLayout.PageHeight
-            If LoadedPageLayout.LayoutCode.ToLower = "true" Then
+            If LoadedPageLayout.Landscape.ToLower = "true" Then
                 Radhx.Checked = True
             Else
                 Radzx.Checked = True
             End If
-            Texphdir.Text = LoadedPageLayout.PhotoFlag
+            Texphdir.Text = LoadedPageLayout.PhotoDirectory
             ' The saved photo column is applied only if Comcol holds that many items, which
             ' happens only after a spreadsheet is loaded.
-            If Comcol.Items.Count > LoadedPageLayout.phocol Then
-                Comcol.SelectedIndex = LoadedPageLayout.phocol
+            If Comcol.Items.Count > LoadedPageLayout.PhotoColumn Then
+                Comcol.SelectedIndex = LoadedPageLayout.PhotoColumn
             End If
-            ExtensionComboBox.Text = LoadedPageLayout.ControlMode
+            ExtensionComboBox.Text = LoadedPageLayout.PhotoExtension
             NUptop.Value = LoadedPageLayout.martop
             NUpbutm.Value = LoadedPageLayout.marbut
             NUpleft.Value = LoadedPageLayout.marleft
             NUpright.Value = LoadedPageLayout.marright
             Bupaok.PerformClick()
-            HcotNumericUpDown.Value = LoadedPageLayout.hcot
+            CardsPerRowNumericUpDown.Value = LoadedPageLayout.hcot
             NUscot.Value = LoadedPageLayout.scot
-            HjgNumericUpDown.Value = LoadedPageLayout.RowSpacing
-            SjgNumericUpDown.Value = LoadedPageLayout.ColumnSpacing
+            HorizontalGapNumericUpDown.Value = LoadedPageLayout.HorizontalGap
+            VerticalGapNumericUpDown.Value = LoadedPageLayout.VerticalGap
             Texcaw.Text = LoadedPageLayout.CardWidth
             Texcah.Text = LoadedPageLayout.CardHeight
             _textEdited = True
@@ -518,7 +517,7 @@ Partial Public Class Form1
 
             bmpatst = mbstra
             For Each hm As DrawItem In pk
-                Dim xl = hm.LabelText
+                Dim xl = hm.Kind
                 If xl = "A" Then
                     Dim tex As New TextBox
                     tex.Text = hm.Text
@@ -544,13 +543,13 @@ Partial Public Class Form1
                     ' A saved column beyond the grid's columns, as when no spreadsheet is open,
                     ' falls back to the saved text.
                     If hm.ColumnIndex < Grid1.Cols Then
-                        lab.Text = Grid1.Cell(_headerRowCount, hm.ColumnIndex).Text
+                        lab.Text = Grid1.Cell(_previewRow, hm.ColumnIndex).Text
                     Else
                         lab.Text = hm.Text
                     End If
 
-                    lab.AccessibleName = hm.Date
-                    lab.AccessibleDescription = hm.Remark
+                    lab.AccessibleName = hm.Underline
+                    lab.AccessibleDescription = hm.Alignment
                     lab.Font = hm.TextFont
                     lab.ForeColor = hm.TextColor
                     lab.BackColor = Color.Gainsboro
@@ -558,7 +557,7 @@ Partial Public Class Form1
                     lab.Left = hm.Left
                     lab.Top = hm.top
                     lab.Size = hm.BoxSize
-                    lab.Tag = hm.tagst
+                    lab.Tag = hm.Tag
                     AddHandler lab.MouseDown, AddressOf downbut
                     AddHandler lab.MouseMove, AddressOf movebut
                     AddHandler lab.Move, AddressOf norecbut
@@ -571,10 +570,10 @@ Partial Public Class Form1
                     pho.Left = hm.Left
                     pho.Top = hm.top
                     pho.Size = hm.BoxSize
-                    pho.Tag = hm.tagst
+                    pho.Tag = hm.Tag
                     ' A missing image falls back to tp.jpg in the program folder.
-                    If File.Exists(hm.imeph) Then
-                        pho.Image = Image.FromFile(hm.imeph)
+                    If File.Exists(hm.ImagePath) Then
+                        pho.Image = Image.FromFile(hm.ImagePath)
                     Else
                         pho.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "tp.jpg"))
                     End If
@@ -591,7 +590,7 @@ Partial Public Class Form1
                     pho.Left = hm.Left
                     pho.Top = hm.top
                     pho.Size = hm.BoxSize
-                    pho.Tag = hm.tagst
+                    pho.Tag = hm.Tag
                     ' Photo-field objects always show the ph.jpg placeholder on the layout,
                     ' whatever the saved record holds.
                     pho.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "ph.jpg"))
@@ -604,7 +603,7 @@ Partial Public Class Form1
                 If xl = "E" Then
                     Dim myyzbm As New PostalCodeControl
                     If hm.ColumnIndex < Grid1.Cols Then
-                        myyzbm.PostalCode = Grid1.Cell(_headerRowCount, hm.ColumnIndex).Text
+                        myyzbm.PostalCode = Grid1.Cell(_previewRow, hm.ColumnIndex).Text
                     Else
                         ' Without a matching column, the box shows a fixed sample code.
                         myyzbm.PostalCode = "744300"
@@ -613,7 +612,7 @@ Partial Public Class Form1
                     myyzbm.Font = hm.TextFont
                     myyzbm.PopupMenu = ItemContextMenu
                     _activePanel.Controls.Add(myyzbm)
-                    myyzbm.Tag = hm.tagst
+                    myyzbm.Tag = hm.Tag
                     myyzbm.Left = hm.Left
                     myyzbm.Top = hm.top
                     myyzbm.Size = hm.BoxSize
@@ -637,7 +636,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub TBuopmb_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TemplateButton.Click
+    Private Sub TemplateButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TemplateButton.Click
         opmb()
     End Sub
 

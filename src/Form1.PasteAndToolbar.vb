@@ -317,7 +317,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub Grogj_MouseHover(sender As Object, e As System.EventArgs) Handles ObjectGroupBox.MouseHover
+    Private Sub ObjectGroupBox_MouseHover(sender As Object, e As System.EventArgs) Handles ObjectGroupBox.MouseHover
         If opexce = False Then
             MsgBox("请先打开Excel数据表，点击工具栏上的第一个打开按钮。")
 
@@ -326,8 +326,8 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub Numtcrow_ValueChanged(sender As Object, e As System.EventArgs) Handles HeaderRowCounter.ValueChanged
-        _headerRowCount = Convert.ToInt32(HeaderRowCounter.Value)
+    Private Sub PreviewRowNumericUpDown_ValueChanged(sender As Object, e As System.EventArgs) Handles PreviewRowNumericUpDown.ValueChanged
+        _previewRow = Convert.ToInt32(PreviewRowNumericUpDown.Value)
 
 
     End Sub
@@ -346,11 +346,11 @@ Partial Public Class Form1
         printzs("p")
     End Sub
 
-    Private Sub ConMen_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles ItemContextMenu.Opening
+    Private Sub ItemContextMenu_Opening(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles ItemContextMenu.Opening
 
     End Sub
 
-    Private Sub TButLdq_Click(sender As System.Object, e As System.EventArgs) Handles LeftAlignButton.Click
+    Private Sub LeftAlignButton_Click(sender As System.Object, e As System.EventArgs) Handles LeftAlignButton.Click
         If ACrol Is Nothing Then
             MsgBox("请先选择一个对象，再设置")
             Exit Sub
@@ -362,7 +362,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub TButCdq_Click(sender As System.Object, e As System.EventArgs) Handles CenterAlignButton.Click
+    Private Sub CenterAlignButton_Click(sender As System.Object, e As System.EventArgs) Handles CenterAlignButton.Click
         If ACrol Is Nothing Then
             MsgBox("请先选择一个对象，再设置")
             Exit Sub
@@ -371,7 +371,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub TButRdq_Click(sender As System.Object, e As System.EventArgs) Handles RdqToolbarButton.Click
+    Private Sub RightAlignButton_Click(sender As System.Object, e As System.EventArgs) Handles RightAlignButton.Click
         If ACrol Is Nothing Then
             MsgBox("请先选择一个对象，再设置")
             Exit Sub
@@ -404,7 +404,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub NUhcot_ValueChanged(sender As System.Object, e As System.EventArgs) Handles HcotNumericUpDown.ValueChanged
+    Private Sub CardsPerRowNumericUpDown_ValueChanged(sender As System.Object, e As System.EventArgs) Handles CardsPerRowNumericUpDown.ValueChanged
         _textEdited = False
     End Sub
 

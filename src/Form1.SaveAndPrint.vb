@@ -22,18 +22,18 @@ Partial Public Class Form1
         End If
         CurrentPageLayout.PageWidth = Texw.Text
         CurrentPageLayout.PageHeight = Texh.Text
-        CurrentPageLayout.LayoutCode = Radhx.Checked.ToString
-        CurrentPageLayout.PhotoFlag = Texphdir.Text
-        CurrentPageLayout.phocol = Comcol.SelectedIndex
-        CurrentPageLayout.ControlMode = ExtensionComboBox.Text
+        CurrentPageLayout.Landscape = Radhx.Checked.ToString
+        CurrentPageLayout.PhotoDirectory = Texphdir.Text
+        CurrentPageLayout.PhotoColumn = Comcol.SelectedIndex
+        CurrentPageLayout.PhotoExtension = ExtensionComboBox.Text
         CurrentPageLayout.martop = NUptop.Value
         CurrentPageLayout.marbut = NUpbutm.Value
         CurrentPageLayout.marleft = NUpleft.Value
         CurrentPageLayout.marright = NUpright.Value
-        CurrentPageLayout.hcot = HcotNumericUpDown.Value
+        CurrentPageLayout.hcot = CardsPerRowNumericUpDown.Value
         CurrentPageLayout.scot = NUscot.Value
-        CurrentPageLayout.RowSpacing = HjgNumericUpDown.Value
-        CurrentPageLayout.ColumnSpacing = SjgNumericUpDown.Value
+        CurrentPageLayout.HorizontalGap = HorizontalGapNumericUpDown.Value
+        CurrentPageLayout.VerticalGap = VerticalGapNumericUpDown.Value
         CurrentPageLayout.CardWidth = Texcaw.Text
         CurrentPageLayout.CardHeight = Texcah.Text
         ' A background cleared by Butrec or by New is not saved.
@@ -43,7 +43,7 @@ Partial Public Class Form1
             Dim who As String = whodx(con.Tag)
             If Array.IndexOf(New String() {"A", "B", "C", "D", "E", "F"}, who) >= 0 Then
                 Dim dx As New DrawItem
-                dx.LabelText = who
+                dx.Kind = who
                 dx.Left = con.Left
                 dx.top = con.Top
                 dx.BoxSize = con.Size
@@ -52,10 +52,10 @@ Partial Public Class Form1
                 dx.Text = con.Text
                 dx.ColumnIndex = dxindex(con.Tag)
                 ' A picture's tag holds its image path after the letter.
-                If who = "C" Then dx.imeph = CStr(con.Tag).Substring(1)
-                dx.tagst = con.Tag
-                dx.Date = con.AccessibleName
-                dx.Remark = con.AccessibleDescription
+                If who = "C" Then dx.ImagePath = CStr(con.Tag).Substring(1)
+                dx.Tag = con.Tag
+                dx.Underline = con.AccessibleName
+                dx.Alignment = con.AccessibleDescription
                 DrawItemList.Add(dx)
             End If
         Next
@@ -149,8 +149,8 @@ Partial Public Class Form1
                 For sr As Integer = 0 To scot - 1
                     For hr As Integer = 0 To hcot - 1
                         If dyyls > lr Then Exit For
-                        Dim x As Single = ps.Margins.Left + hr * (kzw * pxtoin + HjgNumericUpDown.Value)
-                        Dim y As Single = ps.Margins.Top + sr * (kzh * pxtoin + SjgNumericUpDown.Value)
+                        Dim x As Single = ps.Margins.Left + hr * (kzw * pxtoin + HorizontalGapNumericUpDown.Value)
+                        Dim y As Single = ps.Margins.Top + sr * (kzh * pxtoin + VerticalGapNumericUpDown.Value)
                         printcard(g, x, y, dyyls)
                         dyyls += 1
                     Next
@@ -190,7 +190,7 @@ Partial Public Class Form1
             Select Case whodx(con.Tag)
                 Case "A"
                     g.DrawString(con.Text, f, br, rc, sf)
-                    If GdFkCheckBox.Checked Then g.DrawRectangle(Pens.Black, rc.X, rc.Y, rc.Width, rc.Height)
+                    If FixedTextBorderCheckBox.Checked Then g.DrawRectangle(Pens.Black, rc.X, rc.Y, rc.Width, rc.Height)
                 Case "B"
                     g.DrawString(Grid1.Cell(r, dxindex(con.Tag)).Text, f, br, rc, sf)
                     If Chetcfk.Checked Then g.DrawRectangle(Pens.Black, rc.X, rc.Y, rc.Width, rc.Height)

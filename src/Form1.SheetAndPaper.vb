@@ -28,7 +28,7 @@ Partial Public Class Form1
         ' setpaper turns Groymset on, so it has to be turned off again after that call; card
         ' layout stays locked until the paper is confirmed.
         Groymset.Enabled = False
-        _headerRowCount = Convert.ToInt32(HeaderRowCounter.Value)
+        _previewRow = Convert.ToInt32(PreviewRowNumericUpDown.Value)
         Call tooltf(False)
         Groymset.Enabled = False
     End Sub
@@ -665,7 +665,7 @@ Partial Public Class Form1
 
     Private Sub Butymset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butymset.Click
         Dim ssx, sxx As New Size
-        hcot = Convert.ToInt32(HcotNumericUpDown.Value)
+        hcot = Convert.ToInt32(CardsPerRowNumericUpDown.Value)
         scot = Convert.ToInt32(NUscot.Value)
         ' Without a typed card size, the paper is split evenly. Example: width 827, margins 50 +
         ' 50, 2 columns, gap 10 gives (827 − 100 − 10) / 2 = 358.5 per card.
@@ -680,11 +680,11 @@ Partial Public Class Form1
                 thish = ps.PaperSize.Width
 
             End If
-            kzw = (thisw - ps.Margins.Left - ps.Margins.Right - (hcot - 1) * HjgNumericUpDown.Value) / hcot
-            kzh = (thish - ps.Margins.Top - ps.Margins.Bottom - (scot - 1) * SjgNumericUpDown.Value) / scot
+            kzw = (thisw - ps.Margins.Left - ps.Margins.Right - (hcot - 1) * HorizontalGapNumericUpDown.Value) / hcot
+            kzh = (thish - ps.Margins.Top - ps.Margins.Bottom - (scot - 1) * VerticalGapNumericUpDown.Value) / scot
             sxx = New Size(kzw, kzh)
-            Texcaw.Text = xstommX(kzw)
-            Texcah.Text = xstommY(kzh)
+            Texcaw.Text = PixelToMmX(kzw)
+            Texcah.Text = PixelToMmY(kzh)
 
             Panemb.Size = sxx
         Else

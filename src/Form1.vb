@@ -88,7 +88,7 @@ Partial Public Class Form1
     Dim bmpatst2 As String = ""
     Dim pm1 As Boolean = True
     Dim pm2 As Boolean = False
-    Dim _headerRowCount As Integer = 0
+    Dim _previewRow As Integer = 0
 
     ''' <summary>
     ''' Rectangle is a Structure and these are Public fields. Other code can set zcrec.X directly,

@@ -23,8 +23,8 @@ Partial Class Form2
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.Button1 = New System.Windows.Forms.Button()
-        Me.FirstCodeLabel = New WindowsApplication1.PostalCodeControl()
-        Me.SecondCodeLabel = New WindowsApplication1.PostalCodeControl()
+        Me.FirstPostalCode = New WindowsApplication1.PostalCodeControl()
+        Me.SecondPostalCode = New WindowsApplication1.PostalCodeControl()
         Me.SuspendLayout()
         '
         'Button1
@@ -36,45 +36,45 @@ Partial Class Form2
         Me.Button1.Text = "Button1"
         Me.Button1.UseVisualStyleBackColor = True
         '
-        'FirstCodeLabel
+        'FirstPostalCode
         '
-        Me.FirstCodeLabel.AutoSize = True
-        Me.FirstCodeLabel.BackColor = System.Drawing.Color.Transparent
-        Me.FirstCodeLabel.PostalCode = "345678"
-        Me.FirstCodeLabel.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.FirstCodeLabel.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
-        Me.FirstCodeLabel.Location = New System.Drawing.Point(65, 40)
-        Me.FirstCodeLabel.Name = "FirstCodeLabel"
-        Me.FirstCodeLabel.Size = New System.Drawing.Size(185, 38)
-        Me.FirstCodeLabel.TabIndex = 0
+        Me.FirstPostalCode.AutoSize = True
+        Me.FirstPostalCode.BackColor = System.Drawing.Color.Transparent
+        Me.FirstPostalCode.PostalCode = "345678"
+        Me.FirstPostalCode.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.FirstPostalCode.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
+        Me.FirstPostalCode.Location = New System.Drawing.Point(65, 40)
+        Me.FirstPostalCode.Name = "FirstPostalCode"
+        Me.FirstPostalCode.Size = New System.Drawing.Size(185, 38)
+        Me.FirstPostalCode.TabIndex = 0
         '
-        'SecondCodeLabel
+        'SecondPostalCode
         '
-        Me.SecondCodeLabel.AutoSize = True
-        Me.SecondCodeLabel.BackColor = System.Drawing.Color.Transparent
-        Me.SecondCodeLabel.PostalCode = "658935"
-        Me.SecondCodeLabel.ForeColor = System.Drawing.SystemColors.WindowText
-        Me.SecondCodeLabel.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
-        Me.SecondCodeLabel.Location = New System.Drawing.Point(65, 93)
-        Me.SecondCodeLabel.Name = "SecondCodeLabel"
-        Me.SecondCodeLabel.Size = New System.Drawing.Size(185, 38)
-        Me.SecondCodeLabel.TabIndex = 2
+        Me.SecondPostalCode.AutoSize = True
+        Me.SecondPostalCode.BackColor = System.Drawing.Color.Transparent
+        Me.SecondPostalCode.PostalCode = "658935"
+        Me.SecondPostalCode.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.SecondPostalCode.Font = New System.Drawing.Font("宋体", 21.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
+        Me.SecondPostalCode.Location = New System.Drawing.Point(65, 93)
+        Me.SecondPostalCode.Name = "SecondPostalCode"
+        Me.SecondPostalCode.Size = New System.Drawing.Size(185, 38)
+        Me.SecondPostalCode.TabIndex = 2
         '
         'Form2
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(292, 266)
-        Me.Controls.Add(Me.SecondCodeLabel)
+        Me.Controls.Add(Me.SecondPostalCode)
         Me.Controls.Add(Me.Button1)
-        Me.Controls.Add(Me.FirstCodeLabel)
+        Me.Controls.Add(Me.FirstPostalCode)
         Me.Name = "Form2"
         Me.Text = "Form2"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents FirstCodeLabel As PostalCodeControl
+    Friend WithEvents FirstPostalCode As PostalCodeControl
     Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents SecondCodeLabel As WindowsApplication1.PostalCodeControl
+    Friend WithEvents SecondPostalCode As WindowsApplication1.PostalCodeControl
 End Class

@@ -12,7 +12,7 @@ Module Module2
     ''' must be stored back after changes.
     ''' </summary>
     Public Structure DrawItem
-        Public LabelText As String '对象类型
+        Public Kind As String '对象类型
         Public BoxSize As Size '对象大小
         Public top As Single '对象上边距
         Public Left As Single '对象左边距
@@ -20,10 +20,10 @@ Module Module2
         Public TextColor As Color '对象颜色
         Public Text As String '文本
         Public ColumnIndex As Integer '列
-        Public imeph As String '图片路径
-        Public tagst As String '标志
-        Public [Date] As String '年月日
-        Public Remark As String
+        Public ImagePath As String '图片路径
+        Public Tag As String '标志
+        Public Underline As String '下划线
+        Public Alignment As String '对齐
         Public Url As String
     End Structure
     ''' <summary>
@@ -32,10 +32,10 @@ Module Module2
     Public Structure PageLayout
         Public PageWidth As String '模板宽度
         Public PageHeight As String '模板长
-        Public LayoutCode As String '模板当前页
-        Public PhotoFlag As String '模板页数
-        Public phocol As String '模板页列
-        Public ControlMode As String '模板控制码
+        Public Landscape As String '横向
+        Public PhotoDirectory As String '照片目录
+        Public PhotoColumn As String '照片列
+        Public PhotoExtension As String '照片扩展名
         Public martop As String '边界上
         Public marbut As String '边界下
         Public marleft As String '边界左
@@ -43,10 +43,10 @@ Module Module2
         Public BackgroundImage As String '底页图片
         Public hcot As String '横向张数
         Public scot As String '竖向张数
-        Public RowSpacing As String '横向间隔
-        Public ColumnSpacing As String '竖向间隔
-        Public CardWidth As String '图片宽度
-        Public CardHeight As String '图片高度
+        Public HorizontalGap As String '横向间隔
+        Public VerticalGap As String '竖向间隔
+        Public CardWidth As String '卡证宽度
+        Public CardHeight As String '卡证高度
     End Structure
     Public coltype() As String
     Public frow, lrow As Integer
@@ -345,18 +345,18 @@ Module Module2
         mbnode = xnode.SelectSingleNode("descendant::bmxx")
         LoadedPageLayout.PageWidth = mbnode.SelectSingleNode("./pw").InnerText
         LoadedPageLayout.PageHeight = mbnode.SelectSingleNode("./ph").InnerText
-        LoadedPageLayout.LayoutCode = mbnode.SelectSingleNode("./lac").InnerText
-        LoadedPageLayout.PhotoFlag = mbnode.SelectSingleNode("./pho").InnerText
-        LoadedPageLayout.phocol = mbnode.SelectSingleNode("./phocol").InnerText
-        LoadedPageLayout.ControlMode = mbnode.SelectSingleNode("./kzm").InnerText
+        LoadedPageLayout.Landscape = mbnode.SelectSingleNode("./lac").InnerText
+        LoadedPageLayout.PhotoDirectory = mbnode.SelectSingleNode("./pho").InnerText
+        LoadedPageLayout.PhotoColumn = mbnode.SelectSingleNode("./phocol").InnerText
+        LoadedPageLayout.PhotoExtension = mbnode.SelectSingleNode("./kzm").InnerText
         LoadedPageLayout.martop = mbnode.SelectSingleNode("./mtop").InnerText
         LoadedPageLayout.marbut = mbnode.SelectSingleNode("./mbut").InnerText
         LoadedPageLayout.marleft = mbnode.SelectSingleNode("./mleft").InnerText
         LoadedPageLayout.marright = mbnode.SelectSingleNode("./mright").InnerText
         LoadedPageLayout.hcot = mbnode.SelectSingleNode("./hcot").InnerText
         LoadedPageLayout.scot = mbnode.SelectSingleNode("./scot").InnerText
-        LoadedPageLayout.RowSpacing = mbnode.SelectSingleNode("./hjg").InnerText
-        LoadedPageLayout.ColumnSpacing = mbnode.SelectSingleNode("./sjg").InnerText
+        LoadedPageLayout.HorizontalGap = mbnode.SelectSingleNode("./hjg").InnerText
+        LoadedPageLayout.VerticalGap = mbnode.SelectSingleNode("./sjg").InnerText
         LoadedPageLayout.CardWidth = mbnode.SelectSingleNode("./carw").InnerText
         LoadedPageLayout.CardHeight = mbnode.SelectSingleNode("./carh").InnerText
         LoadedPageLayout.BackgroundImage = mbnode.SelectSingleNode("./bjph").InnerText
@@ -365,15 +365,15 @@ Module Module2
         xmlDnode = xnode.SelectSingleNode("descendant::dxxx")
         ' Each child of dxxx becomes one DrawItem, in document order.
         For Each xtnode As XmlNode In xmlDnode.ChildNodes
-            dx1.LabelText = xtnode.SelectSingleNode("./lx").InnerText
+            dx1.Kind = xtnode.SelectSingleNode("./lx").InnerText
             dx1.top = xtnode.SelectSingleNode("./top").InnerText
             dx1.Left = xtnode.SelectSingleNode("./lef").InnerText
             dx1.BoxSize.Width = xtnode.SelectSingleNode("./dw").InnerText
             dx1.BoxSize.Height = xtnode.SelectSingleNode("./dh").InnerText
             dx1.Text = xtnode.SelectSingleNode("./dtx").InnerText
             dx1.ColumnIndex = xtnode.SelectSingleNode("./dcol").InnerText
-            dx1.imeph = xtnode.SelectSingleNode("./img").InnerText
-            dx1.tagst = xtnode.SelectSingleNode("./tag").InnerText
+            dx1.ImagePath = xtnode.SelectSingleNode("./img").InnerText
+            dx1.Tag = xtnode.SelectSingleNode("./tag").InnerText
             Dim t As String = xtnode.SelectSingleNode("./dfont").InnerText
             If t <> "" Then
                 Dim d1() As String = t.Split(",")
@@ -396,8 +396,8 @@ Module Module2
                 Dim coor As Color = System.Drawing.Color.FromArgb(ddr, ddg, ddb, dda)
                 dx1.TextColor = coor
             End If
-            dx1.Date = xtnode.SelectSingleNode("./nyr").InnerText
-            dx1.Remark = xtnode.SelectSingleNode("./alm").InnerText
+            dx1.Underline = xtnode.SelectSingleNode("./nyr").InnerText
+            dx1.Alignment = xtnode.SelectSingleNode("./alm").InnerText
             ' DrawItem is a structure, so Add boxes a copy of dx1; later changes to dx1 in the
             ' loop do not alter items already in the list.
             newdx.Add(dx1)
@@ -433,16 +433,16 @@ Module Module2
             myph.InnerText = xx.PageHeight
             mbnode.AppendChild(myph)
             Dim mylac As XmlElement = xml.CreateElement("lac")
-            mylac.InnerText = xx.LayoutCode
+            mylac.InnerText = xx.Landscape
             mbnode.AppendChild(mylac)
             Dim myphsu As XmlElement = xml.CreateElement("pho")
-            myphsu.InnerText = xx.PhotoFlag
+            myphsu.InnerText = xx.PhotoDirectory
             mbnode.AppendChild(myphsu)
             Dim myphcol As XmlElement = xml.CreateElement("phocol")
-            myphcol.InnerText = xx.phocol
+            myphcol.InnerText = xx.PhotoColumn
             mbnode.AppendChild(myphcol)
             Dim myzkm As XmlElement = xml.CreateElement("kzm")
-            myzkm.InnerText = xx.ControlMode
+            myzkm.InnerText = xx.PhotoExtension
             mbnode.AppendChild(myzkm)
             Dim mymartop As XmlElement = xml.CreateElement("mtop")
             mymartop.InnerText = xx.martop
@@ -463,10 +463,10 @@ Module Module2
             myscot.InnerText = xx.scot
             mbnode.AppendChild(myscot)
             Dim myhjg As XmlElement = xml.CreateElement("hjg")
-            myhjg.InnerText = xx.RowSpacing
+            myhjg.InnerText = xx.HorizontalGap
             mbnode.AppendChild(myhjg)
             Dim mysjg As XmlElement = xml.CreateElement("sjg")
-            mysjg.InnerText = xx.ColumnSpacing
+            mysjg.InnerText = xx.VerticalGap
             mbnode.AppendChild(mysjg)
             Dim mycarw As XmlElement = xml.CreateElement("carw")
             mycarw.InnerText = xx.CardWidth
@@ -485,7 +485,7 @@ Module Module2
                 tn.SetAttribute("id", coun)
                 Dim btn As XmlElement
                 btn = xml.CreateElement("lx")
-                btn.InnerText = obj.LabelText
+                btn.InnerText = obj.Kind
                 tn.AppendChild(btn)
                 btn = xml.CreateElement("lef")
                 btn.InnerText = obj.Left
@@ -521,17 +521,17 @@ Module Module2
                 btn.InnerText = obj.TextColor.A & "," & obj.TextColor.R & "," & obj.TextColor.G & "," & obj.TextColor.B
                 tn.AppendChild(btn)
                 btn = xml.CreateElement("img")
-                btn.InnerText = obj.imeph
+                btn.InnerText = obj.ImagePath
                 tn.AppendChild(btn)
                 btn = xml.CreateElement("tag")
-                btn.InnerText = obj.tagst
+                btn.InnerText = obj.Tag
                 tn.AppendChild(btn)
                 dxxx.AppendChild(tn)
                 btn = xml.CreateElement("nyr")
-                btn.InnerText = obj.Date
+                btn.InnerText = obj.Underline
                 tn.AppendChild(btn)
                 btn = xml.CreateElement("alm")
-                btn.InnerText = obj.Remark
+                btn.InnerText = obj.Alignment
                 tn.AppendChild(btn)
                 coun = coun + 1
                 dxxx.AppendChild(tn)

@@ -30,7 +30,7 @@ Public Class LayoutTests
     Public Shared Function LaidOut() As Form1
         Dim f As Form1 = NewForm1()
         f.Bupaok.PerformClick()
-        f.HcotNumericUpDown.Value = 2
+        f.CardsPerRowNumericUpDown.Value = 2
         f.NUscot.Value = 2
         f.Butymset.PerformClick()
         Return f
@@ -60,7 +60,7 @@ Public Class LayoutTests
                    f.Texw.Text = "210"
                    f.Texh.Text = "297"
                    f.Bupaok.PerformClick()
-                   f.HcotNumericUpDown.Value = 2
+                   f.CardsPerRowNumericUpDown.Value = 2
                    f.NUscot.Value = 2
                    f.Butymset.PerformClick()
                    ' A4 is 827 x 1169 hundredths of an inch; less margins of 1, split in two.
@@ -103,7 +103,7 @@ Public Class LayoutTests
                    f.Butright.PerformClick()
                    f.Buttop.PerformClick()
                    Assert.Equal(New Size(204, 64), t.Size)
-                   f.WzRadioButton.Checked = True
+                   f.PositionRadioButton.Checked = True
                    f.Butright.PerformClick()
                    f.Butboot.PerformClick()
                    Assert.Equal(New Point(104, 104), t.Location)
@@ -139,10 +139,10 @@ Public Class LayoutTests
                        m.Value = 20
                    Next
                    f.Bupaok.PerformClick()
-                   f.HcotNumericUpDown.Value = 3
+                   f.CardsPerRowNumericUpDown.Value = 3
                    f.NUscot.Value = 2
-                   f.HjgNumericUpDown.Value = 10
-                   f.SjgNumericUpDown.Value = 10
+                   f.HorizontalGapNumericUpDown.Value = 10
+                   f.VerticalGapNumericUpDown.Value = 10
                    f.Butymset.PerformClick()
                    ' Three across the 1169 of the turned page, two down its 827.
                    Assert.Equal("92,97", f.Texcaw.Text & "," & f.Texcah.Text)
@@ -177,9 +177,9 @@ Public Class LayoutTests
         UI.Run(Sub()
                    Dim f As New Form2()
                    f.Show()
-                   f.FirstCodeLabel.T1.Text = ""
-                   UI.Type(f.FirstCodeLabel.T1, "98" & vbCr)
-                   Assert.Equal("945678", f.FirstCodeLabel.PostalCode)
+                   f.FirstPostalCode.T1.Text = ""
+                   UI.Type(f.FirstPostalCode.T1, "98" & vbCr)
+                   Assert.Equal("945678", f.FirstPostalCode.PostalCode)
                    f.Close()
                End Sub)
     End Sub

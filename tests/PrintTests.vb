@@ -95,7 +95,7 @@ Public Class PrintTests
                    f.Chectline.Checked = True
                    Dim a As Control = LayoutTests.Place(f, f.Butgt, 20, 120, 200, 40)
                    UI.Mouse(a, "Down", 5, 5)
-                   f.RdqToolbarButton.PerformClick()
+                   f.RightAlignButton.PerformClick()
                    f.TButuline.PerformClick()
                    Dim pg As Bitmap = Previewed(f)(0)
                    ' The cut lines of the cards, 85 x 54 mm, lie 335 x 213 hundredths of an inch apart.
@@ -116,7 +116,7 @@ Public Class PrintTests
                    Dim f As Form1 = LayoutTests.NewForm1()
                    f.Radhx.Checked = True
                    f.Bupaok.PerformClick()
-                   f.HcotNumericUpDown.Value = 3
+                   f.CardsPerRowNumericUpDown.Value = 3
                    f.NUscot.Value = 2
                    f.Butymset.PerformClick()
                    f.TButopen.PerformClick()

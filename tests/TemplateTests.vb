@@ -19,8 +19,8 @@ Public Class TemplateTests
                    f.NUpleft.Value = 30
                    f.Radhx.Checked = True
                    f.Bupaok.PerformClick()
-                   f.HcotNumericUpDown.Value = 2
-                   f.HjgNumericUpDown.Value = 10
+                   f.CardsPerRowNumericUpDown.Value = 2
+                   f.HorizontalGapNumericUpDown.Value = 10
                    f.Butymset.PerformClick()
                    f.TButopen.PerformClick()
                    Dim a As Control = LayoutTests.Place(f, f.Butgt, 10, 10, 120, 30)
@@ -62,7 +62,7 @@ Public Class TemplateTests
                    f.NUpleft.Value = 1
                    f.Radzx.Checked = True
                    f.Bupaok.PerformClick()
-                   f.HcotNumericUpDown.Value = 1
+                   f.CardsPerRowNumericUpDown.Value = 1
                    f.TemplateButton.PerformClick()
                    UI.FileName = Nothing
                    Assert.Equal(before, Objects(f))
@@ -72,8 +72,8 @@ Public Class TemplateTests
                    Assert.Equal(30D, f.NUpleft.Value)
                    ' The paper takes the template's margins.
                    Assert.Equal(30, CType(UI.Field(f, "ps"), Printing.PageSettings).Margins.Left)
-                   Assert.Equal(2D, f.HcotNumericUpDown.Value)
-                   Assert.Equal(10D, f.HjgNumericUpDown.Value)
+                   Assert.Equal(2D, f.CardsPerRowNumericUpDown.Value)
+                   Assert.Equal(10D, f.HorizontalGapNumericUpDown.Value)
                    Assert.Equal(1, f.Comcol.SelectedIndex)
                    Assert.Equal("744300", f.Panemb.Controls.OfType(Of PostalCodeControl)().Single().PostalCode)
                    Assert.NotNull(f.Panemb.BackgroundImage)
