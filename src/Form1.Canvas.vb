@@ -170,8 +170,7 @@ Partial Public Class Form1
         End If
     End Sub
     Sub movebut(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        Dim ctrol As New Object
-        ctrol = CType(sender, Object)
+        Dim ctrol As Object = sender
         ' Dragging starts only from the lower-right part of the item: right of 80% of its width
         ' and below half its height. For a 100×40 px item that means e.X > 80 and e.Y > 20.
         If e.X > ctrol.Width * 0.8 And e.Y > ctrol.Height * 0.5 Then
@@ -260,7 +259,7 @@ Partial Public Class Form1
         End If
     End Sub
     Public Function tftobe(ByVal tf As String) As Boolean
-        If tf = "T" Then Return True Else Return False
+        Return tf = "T"
     End Function
     Sub norecbut(ByVal sender As Object, ByVal e As System.EventArgs)
         Rec1.Visible = False

@@ -9,10 +9,8 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub TButopen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TButopen.Click
-        Dim bt As String = ""
-        Dim yb As String = ""
-        bt = FileSetting
-        yb = SheetSetting
+        Dim bt As String = FileSetting
+        Dim yb As String = SheetSetting
 
         ' Missing settings or a missing file send the user to the spreadsheet setup dialog instead
         ' of loading.
@@ -172,7 +170,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Butp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butp.Click
-        Dim myimg As Object
+        Dim myimg As PictureBox
         Dim ofdg As New OpenFileDialog()
         ofdg.Filter = "图片文件 (*.bmp)|*.bmp|图片文件 (*.jpg)|*.jpg|所有文件 (*.*)|*.*"
         ofdg.RestoreDirectory = True
@@ -187,7 +185,7 @@ Partial Public Class Form1
                 If TypeOf ACrol Is PictureBox Then
                     myimg = CType(ACrol, PictureBox)
                     myimg.Image = Image.FromFile(Labph.Text)
-                    myimg.SizeMode = (PictureBoxSizeMode.StretchImage)
+                    myimg.SizeMode = PictureBoxSizeMode.StretchImage
                 End If
                 ' A C tag carries the image file path after the letter rather than a column number.
                 ACrol.Tag = "C" + Labph.Text
@@ -208,10 +206,8 @@ Partial Public Class Form1
     ''' VB compares equal to "", yields "N", so untagged controls match no kind.
     ''' </summary>
     Public Function whodx(ByVal s As String) As String
-        Dim who As String = ""
         If s <> "" Then
-            who = s.Substring(0, 1)
-            Return who
+            Return s.Substring(0, 1)
         End If
         Return "N"
     End Function
@@ -221,10 +217,8 @@ Partial Public Class Form1
     ''' characters give 0.
     ''' </summary>
     Public Function dxindex(ByVal s As String) As Integer
-        Dim index As String = ""
         If s.Length < 4 Then Return 0
-        index = s.Substring(1, 3)
-        Return Val(index)
+        Return Val(s.Substring(1, 3))
     End Function
 
     ''' <summary>
@@ -333,7 +327,7 @@ Partial Public Class Form1
             End If
             If whodx(ACrol.Tag) = "E" Then
                 ACrol.Tag = intotag(Val(col1), ACrol.Tag)
-                Dim myyzbm As Object = CType(ACrol, PostalCodeControl)
+                Dim myyzbm As PostalCodeControl = CType(ACrol, PostalCodeControl)
                 If Val(col1) >= 0 Then
                     bm = Grid1.Cell(_previewRow, Val(col1)).Text
                     myyzbm.PostalCode = bm
@@ -494,8 +488,6 @@ Partial Public Class Form1
             Butrec.Text = "清除"
             If pk.Count < 1 Then Exit Sub
 
-            Dim conint As Integer = 0
-            Dim kt As Integer = 0
             Dim deletecol As New ArrayList
 
             ' Objects are collected first and removed afterwards, because changing Controls inside
@@ -504,9 +496,7 @@ Partial Public Class Form1
                 Dim who As String = whodx(con.Tag)
                 If dxlx.Contains(who) Then
                     deletecol.Add(con)
-                    kt = kt + 1
                 End If
-                conint = conint + 1
             Next
 
             If deletecol.Count > 0 Then
@@ -594,7 +584,7 @@ Partial Public Class Form1
                     ' Photo-field objects always show the ph.jpg placeholder on the layout,
                     ' whatever the saved record holds.
                     pho.Image = Image.FromFile(IO.Path.Combine(Application.StartupPath, "ph.jpg"))
-                    pho.SizeMode = (PictureBoxSizeMode.StretchImage)
+                    pho.SizeMode = PictureBoxSizeMode.StretchImage
 
                     AddHandler pho.MouseDown, AddressOf downbut
                     AddHandler pho.MouseMove, AddressOf movebut
@@ -641,8 +631,6 @@ Partial Public Class Form1
     End Sub
 
     Private Sub mbcelear(ByVal pan As Panel)
-        Dim conint As Integer = 0
-        Dim kt As Integer = 0
         Dim deletecol As New ArrayList
         Dim dxlx As String() = {"A", "B", "C", "D", "E", "F"}
         ' This is the same collect-then-remove pass as in opmb, since the collection must not
@@ -651,9 +639,7 @@ Partial Public Class Form1
             Dim who As String = whodx(con.Tag)
             If dxlx.Contains(who) Then
                 deletecol.Add(con)
-                kt = kt + 1
             End If
-            conint = conint + 1
         Next
 
         If deletecol.Count > 0 Then

@@ -41,9 +41,7 @@ Partial Public Class Form1
         Dim vstr As String = ""
         Dim t As Integer
         Dim sqlql As String
-        Dim errstr As String = ""
         Dim i As Integer
-        Dim selsql As String
         Dim ok As Boolean = True
         With Me.Grid1
             For i = 2 To .Rows - 1
@@ -83,9 +81,6 @@ Partial Public Class Form1
         End If
         If t < 0 Then
             MsgBox("保存失败！")
-        Else
-
-            selsql = "select * from " & actable
         End If
 
         ClassDB.disp()
@@ -136,9 +131,7 @@ Partial Public Class Form1
         Dim vstr As String = ""
         Dim t As Integer
         Dim sqlql As String
-        Dim errstr As String = ""
         Dim i As Integer
-        Dim selsql As String
         Dim ok As Boolean = True
         With Me.Grid1
             For i = 2 To .Rows - 1
@@ -173,9 +166,6 @@ Partial Public Class Form1
         End If
         If t < 0 Then
             MsgBox("保存失败！")
-        Else
-
-            selsql = "select * from " & actable
         End If
 
         ClassDB.disp()
@@ -190,7 +180,6 @@ Partial Public Class Form1
         End If
         Dim i As Integer
         Dim delsql As String
-        Dim selsql As String
         Dim t As Integer
         Dim msgstr As String = "确定要删除吗："
         ' The confirmation lists columns 2 through Cols - 2 of the row, separated by "/".
@@ -202,9 +191,6 @@ Partial Public Class Form1
             t = ClassDB.ExecuteNonQuery(delsql)
             If t < 0 Then
                 MsgBox("删除失败！")
-            Else
-
-                selsql = "select * from " & actable
             End If
 
             ClassDB.disp()
@@ -256,9 +242,7 @@ Partial Public Class Form1
 
     Private Sub Butsx_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Butsx.Click
         Try
-            Dim i As Integer = Comxm1.SelectedIndex + 1
             Dim sxstr As String = ""
-            Dim bt As String
             If Comxm1.Text = "" Or Comgx1.Text = "" Or Comvu1.Text = "" Then
                 MsgBox("筛选条件没有设置完整！")
                 Exit Sub
@@ -266,12 +250,8 @@ Partial Public Class Form1
             ' The column is picked by position, so Comxm1 must list the columns in extable order.
             sxstr = extable.Columns(Comxm1.SelectedIndex).ColumnName
             sxstr = sxstr & Comgx1.Text & "'" & Replace(Comvu1.Text, "'", "''") & "'"  '注意,筛字段类型，一定要为文体型才能加单引号。
-            bt = ""
-            Dim ybt As String = ""
-            bt = FileSetting
-            ybt = SheetSetting
             Dim dt As System.Data.DataTable
-            dt = SxGetExcelToDataTableBySheet(bt, ybt, sxstr)
+            dt = GetExcelFilteredRowsBySheet(FileSetting, SheetSetting, sxstr)
             Grid1.SetDataBinding(dt)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical)
@@ -295,15 +275,11 @@ Partial Public Class Form1
         Else
             Try
                 Dim tf As String = ""
-                Dim bt As String
-                Dim ybt = ""
-                bt = FileSetting
-                ybt = SheetSetting
                 ' The grouping column is taken by its position in Comtj, which must match the
                 ' column order of extable.
                 tf = extable.Columns(Comtj.SelectedIndex).ColumnName
                 Dim dt As System.Data.DataTable
-                dt = TjGetExcelToDataTableBySheet(bt, ybt, tf)
+                dt = GetExcelGroupCountsBySheet(FileSetting, SheetSetting, tf)
                 Grid1.SetDataBinding(dt)
 
             Catch ex As Exception
@@ -406,7 +382,7 @@ Partial Public Class Form1
     Private Sub dbcopy()
         Dim OleComm As OleDbCommand = Nothing
         Dim ExConnection As OleDbConnection = Nothing
-        Dim fdbpath, ddbpath, sqlstr, stcsql As String
+        Dim fdbpath, ddbpath, sqlstr As String
         fdbpath = ""
         ddbpath = ""
         sqlstr = ""
@@ -495,7 +471,7 @@ Partial Public Class Form1
         y1 = hf1
         x2 = hf1 * 2
         y2 = picTempw.Height
-        Dim x3, y3, x4, y4 As Single
+        Dim x3, y3 As Single
         x3 = hf2
         y3 = hf2 * 4
 
@@ -537,7 +513,7 @@ Partial Public Class Form1
         y5 = hf1
         x6 = hf1 * 2
         y6 = picTemph.Width
-        Dim x7, y7, x8, y8 As Single
+        Dim x7, y7 As Single
         x7 = hf2
         y7 = hf2 * 4
 

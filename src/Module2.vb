@@ -82,25 +82,21 @@ Module Module2
     Public errcs As Integer = 0
     '去掉末尾的指定符号
     Public Function delast(ByVal st As String, ByRef f As String) As String
-        Dim d As String = ""
         st = st.Trim
         ' Only one trailing f is removed, and only after trimming: delast(" 1,2, ", ",") gives
         ' "1,2".
         If Len(st) > 0 AndAlso Mid(st, Len(st), 1) = f Then
-            d = Mid(st, 1, Len(st) - 1)
-            Return d
+            Return Mid(st, 1, Len(st) - 1)
         Else
             Return st
         End If
     End Function
     '去掉开头
     Public Function delfirst(ByVal st As String, ByRef f As String) As String
-        Dim d As String = ""
         st = st.Trim
         ' Only one leading f is removed, after trimming: delfirst(",a,b", ",") gives "a,b".
         If Mid(st, 1, 1) = f Then
-            d = Mid(st, 2, Len(st) - 1)
-            Return d
+            Return Mid(st, 2, Len(st) - 1)
         Else
             Return st
         End If
@@ -229,7 +225,7 @@ Module Module2
             If myConn IsNot Nothing Then myConn.Dispose()
         End Try
     End Function
-    Public Function TjGetExcelToDataTableBySheet(ByVal FileFullPath As String, ByVal SheetName As String, ByVal fidname As String) As DataTable
+    Public Function GetExcelGroupCountsBySheet(ByVal FileFullPath As String, ByVal SheetName As String, ByVal fidname As String) As DataTable
         '按一个顶上的字符串，依次分页打印
         Dim myConn As System.Data.OleDb.OleDbConnection = Nothing
         Try
@@ -261,7 +257,7 @@ Module Module2
             If myConn IsNot Nothing Then myConn.Dispose()
         End Try
     End Function
-    Public Function SxGetExcelToDataTableBySheet(ByVal FileFullPath As String, ByVal SheetName As String, ByVal wherst As String) As DataTable
+    Public Function GetExcelFilteredRowsBySheet(ByVal FileFullPath As String, ByVal SheetName As String, ByVal wherst As String) As DataTable
         '根据给定的条件筛选Excel表id，返回filename
         Dim myConn As System.Data.OleDb.OleDbConnection = Nothing
         Try
@@ -287,7 +283,7 @@ Module Module2
         End Try
     End Function
  
-    Public Function GetExcelToDataTableBySheet1(ByVal FileFullPath As String, ByVal SheetName As String) As DataTable
+    Public Function GetExcelToDataTableBySheetWithHeader(ByVal FileFullPath As String, ByVal SheetName As String) As DataTable
         Dim fn As String = FileFullPath
         Dim leng As Integer = fn.Length - (fn.LastIndexOf(".") + 1)
         Dim fe As String = fn.Substring(fn.LastIndexOf(".") + 1, leng)
@@ -332,13 +328,10 @@ Module Module2
         ' default.
         On Error Resume Next
         Dim xmlDnode, mbnode As XmlNode
-        Dim d As DrawItem
         Dim myxml As XmlDocument
         Dim xnode As XmlNode
-        Dim dn As Integer = 0
-        Dim xmlpf As String = pt
         myxml = New XmlDocument
-        myxml.Load(xmlpf)
+        myxml.Load(pt)
         xnode = myxml.DocumentElement
         ' Values are found by element name, so the order of elements inside bmxx and each dx does
         ' not matter.
@@ -410,11 +403,7 @@ Module Module2
     ''' </summary>
     Public Sub SaveXmlLayout(ByVal xx As PageLayout, ByVal dxx As ArrayList, ByVal pths As String)
         Try
-            Dim d As Integer
-            Dim newdxnode, newdnodelist As XmlElement
             Dim newxnode As XmlNode
-            Dim fnames As String
-            pths = pths
             Dim attr() As String = {"lx", "top", "dw", "dh", "dtx", "dcol", "dfnt", "dcor"}
             Dim xml As New XmlDocument
             Dim str As New System.Text.StringBuilder
