@@ -94,8 +94,8 @@ Partial Public Class Form1
             MessageBox.Show("没找到打印机")
             Exit Sub
         End If
-        format2.Alignment = StringAlignment.Center
-        format3.Alignment = StringAlignment.Far
+        CenterFormat.Alignment = StringAlignment.Center
+        RightFormat.Alignment = StringAlignment.Far
         pDocument = New PrintDocument
         pDocument.DefaultPageSettings = ps
         AddHandler pDocument.BeginPrint, AddressOf pd_BeginPrint
@@ -182,9 +182,9 @@ Partial Public Class Form1
             Dim rc As New RectangleF(x + con.Left, y + con.Top, con.Width, con.Height)
             Dim br As New SolidBrush(con.ForeColor)
             ' Texts keep their alignment and underline, fixed and fill-in alike.
-            Dim sf As StringFormat = format1
-            If con.AccessibleDescription = "C" Then sf = format2
-            If con.AccessibleDescription = "R" Then sf = format3
+            Dim sf As StringFormat = LeftFormat
+            If con.AccessibleDescription = "C" Then sf = CenterFormat
+            If con.AccessibleDescription = "R" Then sf = RightFormat
             Dim f As Font = con.Font
             If tftobe(con.AccessibleName) Then f = New Font(f, f.Style Or FontStyle.Underline)
             Select Case whodx(con.Tag)
@@ -209,7 +209,7 @@ Partial Public Class Form1
                     For k As Integer = 0 To 5
                         Dim bx As New RectangleF(rc.X + k * (ybw + ybjg), rc.Y, ybw, ybh)
                         If Cheyb.Checked Then g.DrawRectangle(Pens.Black, bx.X, bx.Y, bx.Width, bx.Height)
-                        If k < bm.Length Then g.DrawString(bm.Substring(k, 1), con.Font, br, bx, format2)
+                        If k < bm.Length Then g.DrawString(bm.Substring(k, 1), con.Font, br, bx, CenterFormat)
                     Next
             End Select
         Next

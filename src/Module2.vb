@@ -547,9 +547,9 @@ Module Module2
     Dim fsty() As Drawing.FontStyle = {ftyr, ftyb, ftyi, ftys, ftyu}
     Public DrawItemList As New ArrayList
     Public DrawItemListAlt As New ArrayList
-    Public format1 As New StringFormat(StringFormatFlags.NoClip)
-    Public format2 As New StringFormat(StringFormatFlags.NoClip)
-    Public format3 As New StringFormat(StringFormatFlags.NoClip)
+    Public LeftFormat As New StringFormat(StringFormatFlags.NoClip)
+    Public CenterFormat As New StringFormat(StringFormatFlags.NoClip)
+    Public RightFormat As New StringFormat(StringFormatFlags.NoClip)
 
 
 #Region "注册码序列号算法"

@@ -67,7 +67,7 @@ Public Class PrintTests
                    Dim pgs As List(Of Bitmap) = Previewed(f)
                    Assert.Equal(2, pgs.Count)
                    ' The first card's label shows row 2's name, drawn as printzs draws text.
-                   Using expected As Bitmap = Drawn("张三", label, label.Font, Module2.format1, pgs(0).Size)
+                   Using expected As Bitmap = Drawn("张三", label, label.Font, Module2.LeftFormat, pgs(0).Size)
                        Assert.True(Same(pgs(0), expected, OnPage(label.Bounds)))
                    End Using
                    ' Row 2's photo is found; row 3's (1002) is not, so its place stays white.
@@ -103,7 +103,7 @@ Public Class PrintTests
                    Assert.Equal(New Integer() {335, 670}, Enumerable.Range(100, 600).Where(Function(x) dark(x, 100)).ToArray())
                    Assert.Equal(New Integer() {213, 426}, Enumerable.Range(100, 400).Where(Function(y) dark(100, y)).ToArray())
                    ' A fixed text keeps its alignment and underline.
-                   Using expected As Bitmap = Drawn(a.Text, a, New Font(a.Font, FontStyle.Underline), Module2.format3, pg.Size)
+                   Using expected As Bitmap = Drawn(a.Text, a, New Font(a.Font, FontStyle.Underline), Module2.RightFormat, pg.Size)
                        Assert.True(Same(pg, expected, OnPage(a.Bounds)))
                    End Using
                End Sub)
