@@ -148,7 +148,7 @@ Partial Public Class Form1
             ' is disabled until something is copied again.
             cour = False
             _copiedControl = Nothing
-            pmoa = 0
+            _pasteOffset = 0
             PastMenuItem.Enabled = False
         End If
     End Sub

@@ -658,7 +658,7 @@ Partial Public Class Form1
         End If
         ' Only a reference to the selected control is kept here.
         _copiedControl = ACrol
-        pmoa = 15
+        _pasteOffset = 15
         PastMenuItem.Enabled = True
     End Sub
 

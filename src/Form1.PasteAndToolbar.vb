@@ -2,7 +2,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Pastes the copied control onto _activePanel, offset by pmoa from the source, so repeated
+    ''' Pastes the copied control onto _activePanel, offset by _pasteOffset from the source, so repeated
     ''' pastes cascade instead of stacking. The Tag decides the kind: "A" makes a text box and "B" a
     ''' label.
     ''' </summary>
@@ -20,15 +20,15 @@ Partial Public Class Form1
                 _activePanel.Controls.Add(t)
                 t.Left = 20
                 t.Top = 20
-                t.Left = _copiedControl.Left + pmoa
-                t.Top = _copiedControl.Top + pmoa
+                t.Left = _copiedControl.Left + _pasteOffset
+                t.Top = _copiedControl.Top + _pasteOffset
                 t.Size = _copiedControl.Size
                 t.Tag = _copiedControl.Tag
                 AddHandler t.MouseDown, AddressOf downbut
                 AddHandler t.MouseMove, AddressOf movebut
                 AddHandler t.Move, AddressOf norecbut
                 ' Each text-box paste moves the next one 15 pixels further right and down.
-                pmoa = pmoa + 15
+                _pasteOffset = _pasteOffset + 15
             Case "B"
                 Dim t2 As New Label
                 t2.ContextMenuStrip = ItemContextMenu
@@ -40,11 +40,11 @@ Partial Public Class Form1
                 t2.BackColor = Color.Gainsboro
                 _activePanel.Controls.Add(t2)
                 ' Checks the shifted position against the panel size on each axis.
-                If _copiedControl.Left + pmoa < _activePanel.Width Then
-                    t2.Left = _copiedControl.Left + pmoa
+                If _copiedControl.Left + _pasteOffset < _activePanel.Width Then
+                    t2.Left = _copiedControl.Left + _pasteOffset
 
-                    If _copiedControl.Top + pmoa < _activePanel.Height Then
-                        t2.Top = _copiedControl.Top + pmoa
+                    If _copiedControl.Top + _pasteOffset < _activePanel.Height Then
+                        t2.Top = _copiedControl.Top + _pasteOffset
                     Else
                         MsgBox("超出模板边界，不能粘贴！")
                         _activePanel.Controls.Remove(t2)
@@ -62,7 +62,7 @@ Partial Public Class Form1
                 AddHandler t2.MouseDown, AddressOf downbut
                 AddHandler t2.MouseMove, AddressOf movebut
                 AddHandler t2.Move, AddressOf norecbut
-                pmoa = pmoa + 15
+                _pasteOffset = _pasteOffset + 15
         End Select
 
     End Sub
@@ -437,8 +437,8 @@ Partial Public Class Form1
     Private Sub PastMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PastMenuItem.Click
 
         ' Places the copy at _pasteX/_pasteY instead of at an offset from the source. Nothing
-        ' happens while pmoa is 0.
-        If pmoa > 0 Then
+        ' happens while _pasteOffset is 0.
+        If _pasteOffset > 0 Then
             Select Case whodx(_copiedControl.Tag)
                 Case "A"
                     Dim t As New TextBox
@@ -457,7 +457,7 @@ Partial Public Class Form1
                     AddHandler t.MouseDown, AddressOf downbut
                     AddHandler t.MouseMove, AddressOf movebut
                     AddHandler t.Move, AddressOf norecbut
-                    pmoa = pmoa + 15
+                    _pasteOffset = _pasteOffset + 15
 
                 Case "B"
                     Dim t2 As New Label

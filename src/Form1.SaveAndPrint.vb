@@ -134,7 +134,7 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' One page: from the margins, card after card across and then down, from row dyyls on. The
+    ''' One page: from the margins, card after card across and then down, from row _printRow on. The
     ''' page is drawn three times as fine on a picture first and that picture printed, since Mono's printer
     ''' graphics measure text and pictures in different units.
     ''' </summary>
@@ -148,11 +148,11 @@ Partial Public Class Form1
                 g.ScaleTransform(3, 3)
                 For sr As Integer = 0 To scot - 1
                     For hr As Integer = 0 To hcot - 1
-                        If dyyls > lr Then Exit For
+                        If _printRow > lr Then Exit For
                         Dim x As Single = ps.Margins.Left + hr * (kzw * pxtoin + HorizontalGapNumericUpDown.Value)
                         Dim y As Single = ps.Margins.Top + sr * (kzh * pxtoin + VerticalGapNumericUpDown.Value)
-                        printcard(g, x, y, dyyls)
-                        dyyls += 1
+                        printcard(g, x, y, _printRow)
+                        _printRow += 1
                     Next
                 Next
                 If Not IsRegistered Then
@@ -161,7 +161,7 @@ Partial Public Class Form1
             End Using
             e.Graphics.DrawImage(pg, 0, 0, pb.Width, pb.Height)
         End Using
-        e.HasMorePages = dyyls <= lr And hcot * scot > 0
+        e.HasMorePages = _printRow <= lr And hcot * scot > 0
     End Sub
 
     ''' <summary>

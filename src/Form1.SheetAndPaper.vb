@@ -691,7 +691,7 @@ Partial Public Class Form1
     Private Sub pd_BeginPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
 
         ' Every run, a preview or a print, starts again at the first row of the range.
-        dyyls = Val(frtex.Text)
+        _printRow = Val(frtex.Text)
         ' The flag is set only for a real print run, never for a preview.
         If Not pDocument.PrintController.IsPreview Then
             IsDisplayedFlag = True

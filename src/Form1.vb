@@ -115,10 +115,10 @@ Partial Public Class Form1
     Dim kzh As Single = 0
 
     Dim bjimgpt As String = ""
-    Dim dyyls As Integer = 0
+    Dim _printRow As Integer = 0
     Dim senls As Integer = 0
     Dim bjimgg As Image
-    Dim pmoa As Integer = 0
+    Dim _pasteOffset As Integer = 0
     Dim _pasteX As Integer = 0
     Dim _pasteY As Integer = 0
 
