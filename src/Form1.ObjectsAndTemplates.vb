@@ -48,10 +48,10 @@ Partial Public Class Form1
             ' Default print range is rows 2 to 6 for more than 10 rows and rows 2 to 3 for more
             ' than 5. Smaller sheets keep the current values.
             If Grid1.Rows > 10 Then
-                frtex.Text = 2
+                frtex.Text = DataStartRow
                 lrtex.Text = 6
             ElseIf Grid1.Rows > 5 Then
-                frtex.Text = 2
+                frtex.Text = DataStartRow
                 lrtex.Text = 3
             End If
             getdycol()
@@ -282,7 +282,7 @@ Partial Public Class Form1
         End If
 
         ' Comcol starts with a blank entry, so its selected index equals the grid column number.
-        kmz = Grid1.Cell(2, colint).Text + ExtensionComboBox.Text
+        kmz = Grid1.Cell(DataStartRow, colint).Text + ExtensionComboBox.Text
         Return dirt + kmz
     End Function
 

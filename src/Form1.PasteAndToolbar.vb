@@ -247,7 +247,7 @@ Partial Public Class Form1
 
             ' The first row must be 2 or more and not after the last row. Both boxes go through
             ' Val, so non-numeric text counts as 0.
-            If Val(frtex.Text) < 2 Or Val(frtex.Text) > Val(lrtex.Text) Then
+            If Val(frtex.Text) < DataStartRow Or Val(frtex.Text) > Val(lrtex.Text) Then
                 MsgBox("数据表中检测范围设置错误！请在数据表中用鼠标拖动选择你要检测的行" & Separator & "可为多行，注册观察工具栏中的打印范围中的显示", , "照片检测")
                 Exit Sub
 
@@ -416,7 +416,8 @@ Partial Public Class Form1
         _textEdited = True
     End Sub
     ''' <summary>
-    ''' Switches every toolbar item except TButopen and TBuopmb, which stay usable in both states.
+    ''' Switches every toolbar item except TButopen and TemplateButton (named TBuopmb), which stay
+    ''' usable in both states.
     ''' </summary>
     Public Sub tooltf(ByVal t As Boolean)
         For Each mt In ToolStrip1.Items

@@ -86,7 +86,7 @@ Partial Public Class Form1
             Exit Sub
         End If
         ' Row 1 holds the titles, so the range runs over the data rows 2 to Grid1.Rows - 1.
-        If Val(frtex.Text) < 2 Or Val(frtex.Text) > Val(lrtex.Text) Or Val(lrtex.Text) > Grid1.Rows - 1 Then
+        If Val(frtex.Text) < DataStartRow Or Val(frtex.Text) > Val(lrtex.Text) Or Val(lrtex.Text) > Grid1.Rows - 1 Then
             MsgBox("打印范围设置错误！请在数据表中用鼠标拖动选择要打印的行，或在工具栏的打印范围中输入。")
             Exit Sub
         End If
